@@ -1,0 +1,3 @@
+Public Interface IRTF
+	Function PassThroughRichTextBox(ByVal strRTF As String) As String
+End Interface

@@ -1,0 +1,86 @@
+Imports System.io
+Imports ICSharpCode.SharpZipLib.Zip
+Imports LibLorbeto.Globals.modGlobals
+Imports System.Text
+
+''' <summary>
+''' Reads zip entries one after another. Call OpenZipForRead first, then NextEntry before each
+''' ReadNextEntryToString, and CloseZip at the end.
+''' </summary>
+Public Class clsStream
+    Dim ZipOpen As Boolean
+    Dim strmZipInputStream As ZipInputStream
+    Public Function OpenZipForRead(ByVal Zipfile As String) As Boolean
+        Try
+            ' A failure here is not logged. ZipOpen stays False, so NextEntry returns Nothing and
+            ' ReadNextEntryToString returns False.
+            strmZipInputStream = New ZipInputStream(File.OpenRead(Zipfile))
+            ZipOpen = True
+            Return True
+        Catch ex As Exception
+            ZipOpen = False
+            Return False
+        End Try
+    End Function
+
+    Public Function MoveToLocation(ByVal ZipLoc As Long) As Boolean
+        Try
+            ' Any exception from Seek is reported as False.
+            strmZipInputStream.Seek(ZipLoc, IO.SeekOrigin.Begin)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+
+    Public Function NextEntry() As ZipEntry
+        ' Comparing a Boolean with 0 is the same as testing for False.
+        If ZipOpen = 0 Then
+            Return Nothing
+        Else
+            ' Returns Nothing once no entries remain.
+            Return strmZipInputStream.GetNextEntry()
+        End If
+    End Function
+
+    Public Function ReadNextEntryToString(ByRef strData As String, ByVal asUnicode As Boolean) As Boolean
+        ReadNextEntryToString = 0
+        strData = ""
+        If ZipOpen = 0 Then
+            Return False
+        End If
+        Dim intReadSize As Integer = 2048
+        ' Bounds 0 To 2048 make a 2049-byte buffer, and each Read fills up to that length.
+        Dim bytBuffer(0 To 2048) As Byte
+        Dim strBuilder As New StringBuilder
+        Try
+            intReadSize = strmZipInputStream.Read(bytBuffer, 0, bytBuffer.Length)
+            Do While intReadSize > 0
+                If asUnicode Then
+                    strBuilder.Append(New UTF8Encoding().GetString(bytBuffer, 0, intReadSize))
+                Else
+                    ' ASCIIEncoding turns every byte above 127 into '?'.
+                    strBuilder.Append(New ASCIIEncoding().GetString(bytBuffer, 0, intReadSize))
+                End If
+                intReadSize = strmZipInputStream.Read(bytBuffer, 0, bytBuffer.Length)
+            Loop
+            ' Each read stops at the end of the current entry. On an exception strData stays ""
+            ' and the result is False.
+            ReadNextEntryToString = True
+            strData = strBuilder.ToString
+        Catch ex As Exception
+            cLog.AddAction(ex, System.Reflection.MethodInfo.GetCurrentMethod)
+        End Try
+    End Function
+
+    Public Sub CloseZip()
+        Try
+            strmZipInputStream.Close()
+        Catch ex As Exception
+        Finally
+            ZipOpen = False
+        End Try
+    End Sub
+
+End Class
