@@ -7,5 +7,6 @@ Public Enum InternetState
 	Errored
 	Progress
 	Finished
+	Starting
 
 End Enum

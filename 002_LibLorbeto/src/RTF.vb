@@ -226,6 +226,12 @@ Public Class clsRTF
     Public colDoNotMatch As New clsCollection(Of String)
 
     ''' <summary>
+    ''' Formatting open at the current point of an RTF conversion (StripRichTextFormat).
+    ''' </summary>
+    Public lBold, lItalic, lUnderline, lStrikeThru As Boolean
+    Public lAlignLeft, lAlignCenter, lAlignRight As Boolean
+
+    ''' <summary>
     ''' Converts HTML to markup. The body is used only when both body tags exist. Entities are
     ''' decoded, known tags become markup, styled paragraph alignment becomes [c], [l] or [r],
     ''' remaining tags are stripped, and the result has one paragraph per CRLF line.

@@ -43,7 +43,7 @@ Public Class clsSpell
 
         strContent = CleanPunctuationF(strContent)
 
-        For Each strWord In Split(strContent)
+        For Each strWord In Split(strContent, " ")
             strWord = strWord.Trim
             If strWord.Length > 0 Then
                 Try

@@ -12,7 +12,7 @@ Namespace TaldeFen
         ''' back to the address, and an empty subject becomes "No subject". SMTPPort must be numeric
         ''' or CInt throws.
         ''' </summary>
-        Public Function SendMail(ByVal SMTPServer As String, ByVal SMTPPort As String, ByVal EnableSSL As Boolean, ByVal SMTPUser As String, ByVal SMTPPass As String, ByVal Sendername As String, ByVal SenderEmail As String, ByVal RecipientName As String, ByVal RecipientEmail As String, ByVal Subject As String, ByVal Bodytext As String, ByVal colAttachmentFilenames As Globals.clsCollection(Of String)) As Boolean
+        Public Function SendMail(ByVal SMTPServer As String, ByVal SMTPPort As String, ByVal EnableSSL As Boolean, ByVal SMTPUser As String, ByVal SMTPPass As String, ByVal Sendername As String, ByVal SenderEmail As String, ByVal RecipientName As String, ByVal RecipientEmail As String, ByVal Subject As String, ByVal Bodytext As String, ByVal colAttachmentFilenames As clsCollection(Of String)) As Boolean
             Dim SMTP As SmtpClient
             Dim Message As MailMessage
             Dim attachment As Attachment
