@@ -1,4 +1,4 @@
-Imports LibLorbetoWin.Globals.modGlobals
+Imports LibLorbeto.Globals.modGlobals
 
 ''' <summary>
 ''' Word pairs persist in yr3Dict.txt under DataPath, one "original,new" line each.
@@ -66,7 +66,7 @@ Class clsDict
             ' Leaving right after Remove stops the loop indexing past the shifted items; only the
             ' first match goes.
             For i = 1 To .Count
-                If cText.StringsEqual(.Item(i).oldword, Original) Then
+                If cText.StringsEqual(.Item(i).OriginalWord, Original) Then
                     .Remove(i)
                     Exit For
                 End If

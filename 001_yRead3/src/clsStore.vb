@@ -1,4 +1,4 @@
-Imports LibLorbetoWin.Globals.modGlobals
+Imports LibLorbeto.Globals.modGlobals
 
 Friend Class clsStore
 

@@ -1,16 +1,15 @@
 Imports LibLorbeto
-Imports LibLorbetoWin
-Imports LibLorbetoWin.Globals
+Imports LibLorbeto.Globals
 Friend Class frmMain
     Inherits System.Windows.Forms.Form
-    Private WithEvents Updater As LibLorbetoWin.frmUpdater
+    Private WithEvents Updater As LibLorbeto.frmUpdater
     Private Const ProgName As String = "yRead3"
     Private RunOnExit As String
     Private Const MinFontSize As Short = 7
     Private Const MaxFontSize As Short = 42
-    Private WithEvents Talker As LibLorbetoWin.SJSpeech.clsTalker
-    Private WithEvents SpeechSettings As LibLorbetoWin.SJSpeech.frmConfig
-    Private GUT As LibLorbetoWin.frmGutenbergCatalog
+    Private WithEvents Talker As LibLorbeto.SJSpeech.clsTalker
+    Private WithEvents SpeechSettings As LibLorbeto.SJSpeech.frmConfig
+    Private GUT As LibLorbeto.frmGutenbergCatalog
     Private Paused As Boolean
     Private Stopped As Boolean
     Private SpeakStartPos As Integer
@@ -69,6 +68,7 @@ Friend Class frmMain
         splash.lblTitle.Text = "Loading language files"
         Application.DoEvents()
         Try
+            cLang.Init(My.Application.Info.DirectoryPath)
             mnuLang.DropDownItems.Clear()
             Dim NewCtl As New ToolStripMenuItem
             NewCtl.Text = "English"
@@ -104,7 +104,7 @@ Friend Class frmMain
         ' The program cannot run without the speech objects, so a failure to create either one
         ' ends the process.
         Try
-            Talker = New LibLorbetoWin.SJSpeech.clsTalker
+            Talker = New LibLorbeto.SJSpeech.clsTalker
         Catch ex As Exception
             MsgBox(".Net runtime 3.0 or later required for the speech engine.")
             cLog.LogEvent(".Net runtime 3.0 or later required for the speech engine.")
@@ -112,7 +112,7 @@ Friend Class frmMain
             End
         End Try
         Try
-            SpeechSettings = New LibLorbetoWin.SJSpeech.frmConfig
+            SpeechSettings = New LibLorbeto.SJSpeech.frmConfig
         Catch ex As Exception
             MsgBox(".Net runtime 3.0 or later required for the speech engine.")
             cLog.LogEvent(".Net runtime 3.0 or later required for the speech engine.")
@@ -168,10 +168,10 @@ Friend Class frmMain
         splash.lblTitle.Text = "Loading PG Catalogue"
         Application.DoEvents()
 
-        GUT = New LibLorbetoWin.frmGutenbergCatalog(DataPath, "YOUR-ASSOCIATE-TAG")
+        GUT = New LibLorbeto.frmGutenbergCatalog(DataPath, "YOUR-ASSOCIATE-TAG")
         GUT.LoadCat()
 
-        Updater = New LibLorbetoWin.frmUpdater(False)
+        Updater = New LibLorbeto.frmUpdater(False)
         ' TimerUpdate fires once, 5 seconds after startup, and disables itself on the first tick.
         ' A manual check turns it off so it cannot run a second check.
         TimerUpdate.Enabled = True
@@ -736,7 +736,7 @@ Friend Class frmMain
     End Sub
 
     Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
-        Dim F As New LibLorbetoWin.frmAbout
+        Dim F As New LibLorbeto.frmAbout
         F.HideDonate()
         F.Show()
     End Sub

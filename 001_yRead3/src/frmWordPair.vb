@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On 
-Imports LibLorbetoWin
-Imports LibLorbetoWin.SJSpeech
-Imports LibLorbetoWin.Globals
+Imports LibLorbeto
+Imports LibLorbeto.SJSpeech
+Imports LibLorbeto.Globals
 
 Friend Class frmWordPair
 	Inherits System.Windows.Forms.Form

@@ -169,6 +169,14 @@ Public Class clsHTML
         End Try
     End Function
 
+    Public Function CalcWordCount(ByVal StringToCount As String) As Integer
+        Return cText.Wordcount(StringToCount)
+    End Function
+
+    Public Function MyReplaceF(ByVal StringToAlter As String, ByVal Find As String, ByVal ReplaceWith As String, ByVal CaseSensitive As Boolean) As String
+        Return Replace(StringToAlter, Find, ReplaceWith, , , If(CaseSensitive, CompareMethod.Binary, CompareMethod.Text))
+    End Function
+
     Public Function ConvertBRF(ByVal LoadedString As String) As String
         ' Only "<br />" is matched, in any case. "<br>" and "<br/>" are left for the tag
         ' stripping.

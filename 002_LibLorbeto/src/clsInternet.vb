@@ -10,7 +10,8 @@ Public Class clsInternet
     Private WithEvents Client As Net.WebClient
 
     ''' <summary>
-    ''' Returns the body of Url, or "" when it cannot be read.
+    ''' Returns the body of Url, or "" when it cannot be read. Finished is only raised for file
+    ''' downloads, so that the updater takes no page for its installer.
     ''' </summary>
     Public Function DownloadToString(ByVal Url As String) As String
         Try
@@ -19,7 +20,6 @@ Public Class clsInternet
                 W.Encoding = Text.Encoding.UTF8
                 DownloadToString = W.DownloadString(Url)
             End Using
-            RaiseEvent Progress("Downloaded " & Url, InternetState.Finished)
         Catch ex As Exception
             modGlobals.cLog.AddAction(ex, Reflection.MethodBase.GetCurrentMethod)
             RaiseEvent Progress("Unable to download " & Url & ": " & ex.Message, InternetState.Errored)

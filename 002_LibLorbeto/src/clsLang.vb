@@ -103,6 +103,34 @@ Public Class clsLang
         End Try
     End Function
 
+    ''' <summary>
+    ''' Puts the form's title and the text of each control, menu item and tool button through
+    ''' GetTranslation. Text boxes hold the user's text and are left alone.
+    ''' </summary>
+    Public Sub TranslateForm(Form As Windows.Forms.Form)
+        Form.Text = GetTranslation(Form.Text)
+        TranslateControls(Form.Controls)
+    End Sub
+
+    Private Sub TranslateControls(Controls As Windows.Forms.Control.ControlCollection)
+        For Each Ctl As Windows.Forms.Control In Controls
+            If TypeOf Ctl Is Windows.Forms.ToolStrip Then
+                TranslateItems(DirectCast(Ctl, Windows.Forms.ToolStrip).Items)
+            ElseIf Not TypeOf Ctl Is Windows.Forms.TextBoxBase Then
+                Ctl.Text = GetTranslation(Ctl.Text)
+            End If
+            TranslateControls(Ctl.Controls)
+        Next
+    End Sub
+
+    Private Sub TranslateItems(Items As Windows.Forms.ToolStripItemCollection)
+        For Each Item As Windows.Forms.ToolStripItem In Items
+            Item.Text = GetTranslation(Item.Text)
+            If Item.ToolTipText <> "" Then Item.ToolTipText = GetTranslation(Item.ToolTipText)
+            If TypeOf Item Is Windows.Forms.ToolStripDropDownItem Then TranslateItems(DirectCast(Item, Windows.Forms.ToolStripDropDownItem).DropDownItems)
+        Next
+    End Sub
+
     Public Sub SetLanguage(LanguageName As String)
         ' An unknown name does nothing.
         For I As Integer = 1 To LanguageCount

@@ -14,5 +14,12 @@ Namespace Compat
 
         End Sub
 
+        ''' <summary>
+        ''' The version of the program that is running.
+        ''' </summary>
+        Function AppVersion() As String
+            Return Reflection.Assembly.GetEntryAssembly.GetName.Version.ToString
+        End Function
+
     End Module
 End Namespace

@@ -34,6 +34,12 @@ Public cEncrypt As New clsEncrypt
 Public cRTF As New clsRTF
 Public cReg As New clsReg
 Public cXML As New clsXml
+Public cMath As New clsMath
+Public cDelay As New clsDelay
+Public cSettingsW As New clsSettingsW
+Public cFileSel As New clsFileSel
+Public cHelp As New clsHelp
+Public cSpecialFolders As New clsSpecialFolders
 
 ''' <summary>
 ''' Stays Nothing until a caller assigns a handler.

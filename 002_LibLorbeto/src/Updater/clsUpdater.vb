@@ -285,7 +285,7 @@ Public Class clsUpdater
                     If bUpdateAvailable Then
 
                         'Update web last check time (this was done in v2 only in CodeVB.frmMain.frmMain_Load but it only checked once per day and is now in class)
-                        modGlobals.cSettings.sSet("LastV2UpdateCheck", CompatStd.Now.Date)
+                        modGlobals.cSettings.sSet("UpdateCheckV2Last", CompatStd.Now.Date)
 
                         RaiseEvent ShowOnStatus("Version " & Me.NewVersion.ToUpper & " Is available!", True)
                         modGlobals.cLog.AddAction("Version " & Me.NewVersion.ToUpper & " Is available!")
