@@ -41,6 +41,8 @@ Friend Class frmLex
             F.Text1.Text = Pair.OriginalWord
             F.Text2.Text = Pair.NewWord
             F.ShowDialog()
+            ' The dialog hides itself, and Mono then leaves this window disabled.
+            Enabled = True
             If F.Cancelled OrElse F.Text1.Text.Trim = "" OrElse F.Text2.Text.Trim = "" Then Return False
             Pair.OriginalWord = F.Text1.Text.Trim
             Pair.NewWord = F.Text2.Text.Trim

@@ -335,9 +335,9 @@ Friend Class frmMain
             SpeakStartPos = StartingFrom
             SpeakEndPos = EndOfSentence(RichTextBox1.Text, SpeakStartPos)
 
-            ' If EndOfSentence gives an end before the start, nothing is queued and False is
+            ' If EndOfSentence gives an end at or before the start, nothing is queued and False is
             ' returned, which ends the reading chain.
-            If SpeakEndPos >= SpeakStartPos Then
+            If SpeakEndPos > SpeakStartPos Then
                 Dim SkipToStart As Boolean
 
                 ' Moves the start past leading quotes, apostrophes, line breaks and spaces so they
@@ -495,6 +495,9 @@ Friend Class frmMain
                 'convert some special characters
                 T = Replace(T, "--", " " & Chr(151))
                 T = Replace(T, "-", Chr(150))
+                ' The sentence search expects LF line breaks, which the Windows control keeps;
+                ' Mono's control would keep CRLF.
+                T = Replace(T, vbCrLf, vbLf)
 
                 ' Text containing a backslash is tried as RTF first, and falls back to plain text
                 ' if the control rejects it.

@@ -122,6 +122,9 @@ Public Class clsFile
             p.Start()
         Catch exfnf As IO.FileNotFoundException
             'oh well
+        Catch exShell As ComponentModel.Win32Exception When p.StartInfo.UseShellExecute AndAlso Not Compat.App.IsWindows
+            ' Mono's shell execute does not reach the desktop's opener, so the opener is asked here.
+            Process.Start("xdg-open", """" & p.StartInfo.FileName & """")
         Catch ex2 As Exception
             cLog.AddAction("Cannot run " & p.StartInfo.FileName)
             cLog.AddAction(ex2, System.Reflection.MethodInfo.GetCurrentMethod())
