@@ -200,7 +200,7 @@ Namespace System.Speech.Synthesis
         Private Sub Signal(ByVal Name As String)
             If Speaking Is Nothing OrElse Speaking.HasExited Then Exit Sub
             Try
-                Process.Start(New ProcessStartInfo("kill", "-" & Name & " " & Speaking.Id) With {.UseShellExecute = False}).WaitForExit()
+                Process.Start(New ProcessStartInfo("kill", "-" & Name & " " & Speaking.Id) With {.UseShellExecute = False, .RedirectStandardError = True}).WaitForExit()
             Catch
             End Try
         End Sub

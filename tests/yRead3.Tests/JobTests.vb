@@ -215,4 +215,113 @@ Public Class JobTests
         Assert.Equal(7.0F, OnUI(Function() Restarted.RichTextBox1.Font.SizeInPoints))
         File.Delete(Global.yRead3.modGlobals.SETTINGS_FILE)
     End Sub
+    <Fact>
+    Public Sub GutenbergBookIsDownloadedLoadedAndRead()
+        Dim Main As frmMain = StartMain()
+        Settings.sSet("GutenbergMirror", WebServer())
+        Dim Speech As String = NewSpeechFolder()
+        Dim Gut As LibLorbeto.frmGutenbergCatalog = Field(Main, "GUT")
+        PostToUI(Sub() Main.tsbGut.PerformClick())
+        Assert.True(WaitFor(Function() Gut.Visible))
+        Dim Find = Function(Name As String) OnUI(Function() Gut.Controls.Find(Name, True).Single)
+        OnUI(Sub() DirectCast(Find("cmdUpdate"), Button).PerformClick())
+        Assert.True(File.Exists(DataFile("GutIndex.all")))
+        OnUI(Sub()
+                 Find("txtSearch").Text = "garden"
+                 DirectCast(Find("lvBooks"), ListView).Items(0).Selected = True
+             End Sub)
+        PostToUI(Sub() DirectCast(Find("cmdRead"), Button).PerformClick())
+        Assert.True(WaitFor(Function() Main.RichTextBox1.Text.Contains("The clockmaker kept a garden")))
+        Assert.True(File.Exists(DataFile("pg90001.txt")))
+        Assert.True(WaitFor(Function() WavFiles(Speech).Length >= 1))
+        OnUI(Sub() Main.tsbStop.PerformClick())
+
+        PostToUI(Sub() Main.ProjectGutenbergCatalogToolStripMenuItem.PerformClick())
+        Assert.True(WaitFor(Function() Gut.Visible))
+        PostToUI(Sub() Gut.Close())
+        Assert.True(WaitFor(Function() Not Gut.Visible))
+        Assert.Equal("", OnUI(Function() Gut.FileToRead))
+        Assert.Contains("The clockmaker kept a garden", OnUI(Function() Main.RichTextBox1.Text))
+    End Sub
+
+    <Fact>
+    Public Sub LanguageTranslatesTheWindowAndIsRestored()
+        Dim Main As frmMain = StartMain()
+        Dim French As ToolStripMenuItem = OnUI(Function() Main.mnuLang.DropDownItems(1))
+        OnUI(Sub() French.PerformClick())
+        Assert.Equal("&Fichier", OnUI(Function() Main.mnuSettings.Text))
+        Assert.Equal("Lire", OnUI(Function() Main.tsbPlay.ToolTipText))
+        Assert.True(OnUI(Function() French.Checked))
+        Assert.Equal("Français", Settings.sGet("LangID", ""))
+        Settings.SaveSettings(Global.yRead3.modGlobals.SETTINGS_FILE)
+
+        Dim Restarted As frmMain = StartMain()
+        Assert.Equal("&Fichier", OnUI(Function() Restarted.mnuSettings.Text))
+        Assert.True(OnUI(Function() DirectCast(Restarted.mnuLang.DropDownItems(1), ToolStripMenuItem).Checked))
+        OnUI(Sub() Restarted.mnuLang.DropDownItems(0).PerformClick())
+        Assert.Equal("&File", OnUI(Function() Restarted.mnuSettings.Text))
+        Assert.Equal("Play", OnUI(Function() Restarted.tsbPlay.ToolTipText))
+        File.Delete(Global.yRead3.modGlobals.SETTINGS_FILE)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateIsAnnouncedDownloadedAndKeptForExit()
+        Dim Main As frmMain = StartMain()
+        Settings.sSet("UpdateSite", WebServer())
+        OnUI(Sub() Main.mnuCheckForUpdate.PerformClick())
+        Assert.Equal("3.1.0.0 is available. Click here for details.", OnUI(Function() Main.tsLabel1.Text))
+        Dim Updater As Form = Field(Main, "Updater")
+        Assert.True(OnUI(Function() Updater.Visible))
+        OnUI(Sub() Updater.Controls.OfType(Of Button).Single(Function(B) B.Text = "Download").PerformClick())
+        Dim Installer As String = DataFile("yRead3Upd.exe")
+        Assert.True(WaitFor(Function() CStr(Field(Main, "RunOnExit")) = Installer))
+        Assert.Equal(File.ReadAllText(Path.Combine(Www, "yRead3Setup3100.exe")), File.ReadAllText(Installer))
+        OnUI(Sub() Updater.Close())
+    End Sub
+
+    <Fact>
+    Public Sub LogManualAndWebPagesGoToTheDesktopOpener()
+        Dim Main As frmMain = StartMain()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        OnUI(Sub()
+                 Main.ViewLogFileToolStripMenuItem.PerformClick()
+                 Main.mnuHelp.PerformClick()
+                 Main.mnuyReadPage.PerformClick()
+             End Sub)
+        CallPrivate(Main, "RichTextBox1_LinkClicked", Main.RichTextBox1, New LinkClickedEventArgs("http://www.lorbeto.example/"))
+        Dim LogFile As String = LibLorbeto.Globals.cLog.CurrentLogFilename
+        Dim Manual As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Help", "Index.htm")
+        Assert.True(WaitFor(Function() Opened.Contains(Manual) AndAlso Opened.Contains(LogFile) AndAlso Opened.Contains("http://www.lorbeto.example/yRead3.html") AndAlso Opened.Contains("http://www.lorbeto.example/" & vbLf)))
+        Assert.Contains("Startup Complete", File.ReadAllText(LogFile))
+        Assert.True(File.Exists(Manual))
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsVersionWithoutDonate()
+        Dim Main As frmMain = StartMain()
+        OnUI(Sub() Main.mnuAbout.PerformClick())
+        Dim About As LibLorbeto.frmAbout = OnUI(Function() Application.OpenForms.OfType(Of LibLorbeto.frmAbout).Last)
+        Assert.Equal("Version " & Reflection.Assembly.GetEntryAssembly.GetName.Version.ToString, OnUI(Function() About.Controls.Find("lblVersion", True).Single.Text))
+        Assert.False(OnUI(Function() About.Controls.OfType(Of Panel).Single.Visible))
+        OnUI(Sub() About.Close())
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationRefusesAWrongSerial()
+        Dim Main As frmMain = StartMain()
+        PostToUI(Sub() Main.RegisterToolStripMenuItem.PerformClick())
+        Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of LibLorbeto.frmReg).Any(Function(F) F.Visible)))
+        Dim Reg As Form = OnUI(Function() Application.OpenForms.OfType(Of LibLorbeto.frmReg).Single(Function(F) F.Visible))
+        OnUI(Sub()
+                 Reg.Controls.Find("txtName", True).Single.Text = "Jane Reader"
+                 Reg.Controls.Find("txtSerial", True).Single.Text = "YR312345678"
+                 DirectCast(Reg.Controls.Find("cmdOK", True).Single, Button).PerformClick()
+             End Sub)
+        Assert.Equal("That name and serial number were not accepted.", OnUI(Function() Reg.Controls.Find("lblResult", True).Single.Text))
+        Assert.Equal("", Settings.sGet("RegSer", ""))
+        PostToUI(Sub() Reg.Close())
+        Assert.True(WaitFor(Function() Not Reg.Visible))
+        Assert.True(WaitFor(Function() Main.Text = "yRead3 (Unregistered Version)"))
+        Assert.False(Global.yRead3.modGlobals.Registered)
+    End Sub
 End Class
