@@ -194,7 +194,7 @@ Friend Class frmMain
             StopTalking()
             cSettingsW.StoreWindowSettings("Main", Me)
             cSettings.SaveSettings(SETTINGS_FILE)
-            If RunOnExit <> "" Then cFile.RunFile(RunOnExit)
+            If RunOnExit <> "" Then cFile.RunFileNow(RunOnExit)
         Catch ex As Exception
             cLog.WriteActionsToLog()
         End Try

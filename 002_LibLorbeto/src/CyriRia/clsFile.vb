@@ -107,8 +107,21 @@ Public Class clsFile
     End Sub
 
     ''' <summary>
-    ''' Runs on a thread-pool thread. e.Argument must be the Process set up by a RunFile overload;
-    ''' anything else is logged and nothing starts. A missing file is dropped without a log entry.
+    ''' As RunFile, but the file is started before this returns, for a caller that ends the
+    ''' program next.
+    ''' </summary>
+    Public Sub RunFileNow(ByVal Filename As String)
+        Dim myProcess As New Process
+        myProcess.StartInfo.FileName = Filename
+        myProcess.StartInfo.UseShellExecute = True
+        myProcess.StartInfo.Verb = "open"
+        BGRun_DoWork(Me, New System.ComponentModel.DoWorkEventArgs(myProcess))
+    End Sub
+
+    ''' <summary>
+    ''' Runs on a thread-pool thread, or on the caller's for RunFileNow. e.Argument must be the
+    ''' Process set up by a RunFile overload; anything else is logged and nothing starts. A missing
+    ''' file is dropped without a log entry.
     ''' </summary>
     Private Sub BGRun_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim p As Process
