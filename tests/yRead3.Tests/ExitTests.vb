@@ -1,10 +1,14 @@
 ''' <summary>
-''' The program run as a process, as a user starts it: `mono yRead3.exe FILE` under the display,
-''' driven with xdotool's mouse clicks, since its exit ends the process.
+''' The program run as a process, as a user starts it: `mono yRead3.exe FILE` on a display of its
+''' own, driven with xdotool's mouse clicks, since its exit ends the process.
 ''' </summary>
 Public Class ExitTests
+    Private Shared ReadOnly Display As String = ":" & New Random().Next(100, 999)
+
     Private Shared Function Run(ByVal Command As String, ByVal Args As String) As String
-        Using P As Process = Process.Start(New ProcessStartInfo(Command, Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim Info As New ProcessStartInfo(Command, Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Info.EnvironmentVariables("DISPLAY") = Display
+        Using P As Process = Process.Start(Info)
             Run = P.StandardOutput.ReadToEnd
             P.WaitForExit()
         End Using
@@ -25,18 +29,26 @@ Public Class ExitTests
         Directory.CreateDirectory(DataPath)
         File.WriteAllText(Path.Combine(DataPath, "yRead3.ini"), "UpdateSite," & WebServer() & vbCrLf & "UpdateCheckV2Frequency,1" & vbCrLf)
         Dim Speech As String = NewSpeechFolder()
+        Dim Screen As Process = Process.Start(New ProcessStartInfo("Xvfb", Display & " -screen 0 1024x768x24") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Assert.True(WaitFor(Function() File.Exists("/tmp/.X11-unix/X" & Display.Substring(1))))
         Dim Info As New ProcessStartInfo("mono", "yRead3.exe """ & TempFile("short.txt", "A short text to read.") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory}
         Info.EnvironmentVariables("XDG_DATA_HOME") = Data
+        Info.EnvironmentVariables("DISPLAY") = Display
         Using Program As Process = Process.Start(Info)
-            Program.BeginOutputReadLine()
-            Assert.True(WaitFor(Function() WavFiles(Speech).Length = 1))
-            ' The update check starts 5 s after the start and shows the update window.
-            ClickIn("Check for update", 337, 283)
-            Assert.True(WaitFor(Function() File.Exists(Path.Combine(DataPath, "yRead3Upd.exe"))))
-            ClickIn("Check for update", 430, 283)
-            ClickIn("yRead3 - short.txt", 71, 14)
-            ClickIn("yRead3 - short.txt", 104, 90)
-            Assert.True(Program.WaitForExit(20000), "the program did not exit")
+            Try
+                Program.BeginOutputReadLine()
+                Assert.True(WaitFor(Function() WavFiles(Speech).Length = 1))
+                ' The update check starts 5 s after the start and shows the update window.
+                ClickIn("Check for update", 337, 283)
+                Assert.True(WaitFor(Function() File.Exists(Path.Combine(DataPath, "yRead3Upd.exe"))))
+                ClickIn("Check for update", 430, 283)
+                ClickIn("yRead3 - short.txt", 71, 14)
+                ClickIn("yRead3 - short.txt", 104, 90)
+                Assert.True(Program.WaitForExit(20000), "the program did not exit")
+            Finally
+                If Not Program.HasExited Then Program.Kill()
+                Screen.Kill()
+            End Try
         End Using
         Dim Settings As String = File.ReadAllText(Path.Combine(DataPath, "yRead3.ini"))
         Assert.Contains("MainLeft,", Settings)
