@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 Public Class clsFileSel
     ''' <summary>
     ''' Asks for a file to open; Filter is a list of patterns such as "*.txt;*.rtf". Returns ""

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' The about box: the program's name, version and copyright, and a donate part that HideDonate
 ''' hides.

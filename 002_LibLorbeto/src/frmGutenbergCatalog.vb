@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Text.RegularExpressions
 Imports LibLorbeto.Globals
 
