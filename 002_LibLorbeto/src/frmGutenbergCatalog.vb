@@ -23,7 +23,7 @@ Public Class frmGutenbergCatalog
     ' An entry line: the title (", by" and the author may follow) and the number at its end.
     Private Shared ReadOnly EntryLine As New Regex("^(\S.*?)\s{2,}(\d+)\s*$")
 
-    Private WithEvents txtSearch As New TextBox With {.Location = New Drawing.Point(12, 12), .Width = 480}
+    Private WithEvents txtSearch As New TextBox With {.Name = "txtSearch", .Location = New Drawing.Point(12, 12), .Width = 480}
     Private lvBooks As New ListView With {.Name = "lvBooks", .Location = New Drawing.Point(12, 42), .Size = New Drawing.Size(560, 300), .View = View.Details, .FullRowSelect = True, .MultiSelect = False, .HideSelection = False}
     Private lblStatus As New Label With {.Name = "lblStatus", .Location = New Drawing.Point(12, 350), .Size = New Drawing.Size(560, 20)}
     Private WithEvents cmdRead As New Button With {.Name = "cmdRead", .Text = "Download and read", .Location = New Drawing.Point(12, 378), .Width = 140}
@@ -38,7 +38,6 @@ Public Class frmGutenbergCatalog
         ClientSize = New Drawing.Size(584, 414)
         FormBorderStyle = FormBorderStyle.FixedDialog
         CancelButton = cmdClose
-        txtSearch.Name = "txtSearch"
         lvBooks.Columns.Add("Title", 300)
         lvBooks.Columns.Add("Author", 180)
         lvBooks.Columns.Add("No.", 60)
