@@ -35,8 +35,8 @@ Class clsDict
                 ' Skips the border loops for words not present at all.
                 If InStr(1, Sentence, .Item(i).OriginalWord, CompareMethod.Text) <> 0 Then
                     'now replace matching word+punct combos
-                    For j = 0 To UBound(Puncts) - 1
-                        For k = 0 To UBound(Puncts) - 1
+                    For j = 0 To UBound(Puncts)
+                        For k = 0 To UBound(Puncts)
                             AdjustedSentence = Puncts(k) & .Item(i).OriginalWord & Puncts(j)
                             If InStr(1, Sentence, AdjustedSentence, CompareMethod.Text) Then
                                 Sentence = Replace(Sentence, AdjustedSentence, Puncts(k) & .Item(i).NewWord & Puncts(j), 1, -1, CompareMethod.Text)

@@ -43,11 +43,11 @@ Friend Class frmWordPair
     End Sub
 	
 	Private Sub cmdTestOrig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTestOrig.Click
-		' Both test buttons lower-case the text before speaking it.
-		Talker.Say(LCase(Text1.Text))
+		' Both test buttons lower-case the text before speaking it, when there is a talker.
+		If Talker IsNot Nothing Then Talker.Say(LCase(Text1.Text))
 	End Sub
 	
 	Private Sub cmdTestNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTestNew.Click
-		Talker.Say(LCase(Text2.Text))
+		If Talker IsNot Nothing Then Talker.Say(LCase(Text2.Text))
 	End Sub
 End Class

@@ -35,7 +35,7 @@ Public Module ConstPublic
 	Public unicode_FancyRightQuoteDbl As Char = System.Convert.ToChar(8221)
 	Public unicode_MDash as Char = System.Convert.ToChar(8212)
 	Public unicode_NDash as Char = System.Convert.ToChar(8211)
-    Public unicode_NBSP As Char = System.Convert.ToChar(8239)
+    Public unicode_NBSP As Char = System.Convert.ToChar(160)
     Public unicode_Bullet As Char = System.Convert.ToChar(8226)
 #End Region
 

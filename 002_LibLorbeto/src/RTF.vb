@@ -245,8 +245,9 @@ Public Class clsRTF
             strBody = strHTML
         End If
 
-        strHTML = Replace(strHTML, vbCr, "")
-        strHTML = Replace(strHTML, vbLf, "")
+        ' A line break in the source is only white space, so wrapped text stays one paragraph.
+        strBody = Replace(strBody, vbCr, "")
+        strBody = Replace(strBody, vbLf, " ")
 
         'Fresh approach.
         'Decode.
@@ -274,9 +275,9 @@ Public Class clsRTF
         Next
         strDecoded = Join(Paras, vbCrLf)
 
-        strDecoded = cHTML.StripHTMLF(strDecoded)
-
         strDecoded = Replace(strDecoded, "<br>", vbCrLf, 1, -1, CompareMethod.Text)
+
+        strDecoded = cHTML.StripHTMLF(strDecoded)
 
         'Remove leading tabs/spaces etc.
         strDecoded = cText.EatJunkFromBothEnds(strDecoded)

@@ -354,6 +354,7 @@ Public Class clsDict
             If WithSave Then
                 Return cFile.AppendToUnicodeFile(DictFilename, Word)
             End If
+            Return True
         End If
 
     End Function

@@ -9,7 +9,8 @@ Public Class clsAmazon
 	    SearchString = CompatStd.Replace(SearchString, "-", " ")
 	    SearchString = CompatStd.Replace(SearchString, ",", " ")
 	    SearchString = CompatStd.Replace(SearchString, ConstPublic.ascii_DblQuote, " ")
-	    SearchString = CompatStd.Replace(SearchString, "by", " ")
+	    ' Only the word "by" goes, not the letters inside another word.
+	    SearchString = Text.RegularExpressions.Regex.Replace(SearchString, "\bby\b", " ", Text.RegularExpressions.RegexOptions.IgnoreCase)
 	    ' One pass is not enough, because four spaces become two, so this repeats until no double
 	    ' space remains.
 	    While CompatStd.Instr(SearchString, "  ", CompatStd.CompareMethod.Text) > 0
@@ -44,7 +45,8 @@ Public Class clsAmazon
 		SearchString = CompatStd.Replace(SearchString, "  ", " ")
 	    End While
 
-	    SearchString = CompatStd.Replace(SearchString, " ", "%20")
+	    ' Spaces and characters such as & and # are escaped, so they stay part of the keywords.
+	    SearchString = Uri.EscapeDataString(SearchString)
 
 	    cWWW.WebSiteVisit("http://www.amazon.com/gp/search?ie=UTF8&keywords=" & SearchString & "&tag=" & AssociatesID & "&index=books&linkCode=ur2&camp=1789&creative=9325")
 	Catch ex As Exception

@@ -88,9 +88,9 @@ Public Class clsCollection(Of T)
                     If cCol.Count = 0 Then
                         cCol.Add(cNewItem)
                     Else
-                        ' No offset is applied here, so in 1-based mode After:=i places the
-                        ' item directly after public position i.
-                        cCol.Insert(CInt(After), cNewItem)
+                        ' After:=i places the item directly after public position i, in either
+                        ' mode.
+                        cCol.Insert(CInt(After) + 1 - ZBOffset, cNewItem)
                     End If
                     Return True
                 Else
@@ -234,7 +234,7 @@ Public Class clsCollection(Of T)
 
     Public Function IndexOfItem(cItem As T) As Integer
         For i = 0 To Count() - 1
-            If Item(i).Equals(cItem) Then Return i
+            If cCol.Item(i).Item.Equals(cItem) Then Return i + ZBOffset
         Next
         Return -1
     End Function

@@ -29,7 +29,7 @@ Public Class clsDateSubs
         ' by DateFormatString, DateSeparator or the Date and Double overloads of
         ' ShortFormatDate. LocalDateFormat reads the culture on each call.
         mvarLocalDateFormat = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
-        mvarDateSeparator = CultureInfo.CurrentUICulture.DateTimeFormat.DateSeparator
+        mvarDateSeparator = CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator
         SetupLocale()
     End Sub
 
@@ -234,9 +234,8 @@ Public Class clsDateSubs
             ' values.
             ConvString = CompatStd.Replace(ConvString, "$WEEKDAY$", "$DAY$", 1, -1, CompatStd.CompareMethod.Text)
             ConvString = CompatStd.Replace(ConvString, "$YYYY$", "$YEAR$", 1, -1, CompatStd.CompareMethod.Text)
-            ' Binary compare makes this token case-sensitive; all the others match in any
-            ' case.
-            ConvString = CompatStd.Replace(ConvString, "$DAY$", CompatStd.Format(Compat.CompatStd.Now, "ddd"), 1, -1, CompatStd.CompareMethod.Binary)
+            ' Every token matches in any case.
+            ConvString = CompatStd.Replace(ConvString, "$DAY$", CompatStd.Format(Compat.CompatStd.Now, "ddd"), 1, -1, CompatStd.CompareMethod.Text)
             ConvString = CompatStd.Replace(ConvString, "$DATE$", CompatStd.Format(Compat.CompatStd.Now, "yyyyMMdd"), 1, -1, CompatStd.CompareMethod.Text)
             ConvString = CompatStd.Replace(ConvString, "$MMM$", CompatStd.Format(Compat.CompatStd.Now, "MMM"), 1, -1, CompatStd.CompareMethod.Text)
             ConvString = CompatStd.Replace(ConvString, "$DD$", CompatStd.Format(Compat.CompatStd.Now, "dd"), 1, -1, CompatStd.CompareMethod.Text)

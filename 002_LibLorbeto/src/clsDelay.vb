@@ -39,7 +39,8 @@ Public Class clsDelay
     End Sub
     Public Sub RegularDoEvents()
         Dim i As Double = Date.Now.TimeOfDay.TotalMilliseconds
-        If i > f Then
+        ' A time of day before the last event means the clock passed midnight.
+        If i > f Or i + 300 < f Then
             RaiseEvent DoEventNow()
             f = i + 300
         End If

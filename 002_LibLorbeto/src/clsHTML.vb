@@ -41,8 +41,9 @@ Public Class clsHTML
         ' Chr maps through the system ANSI code page, so the character produced for 149 or 128
         ' depends on it.
         StringToStrip = Replace(StringToStrip, "&bull;", Chr(149), , , CompareMethod.Text)
-        StringToStrip = Replace(StringToStrip, "&prime;", "'", , , CompareMethod.Text)
-        StringToStrip = Replace(StringToStrip, "&Prime;", ConstPublic.ascii_DblQuote, , , CompareMethod.Text)
+        ' Entity names are case-sensitive: &prime; is a single and &Prime; a double prime.
+        StringToStrip = Replace(StringToStrip, "&prime;", "'", , , CompareMethod.Binary)
+        StringToStrip = Replace(StringToStrip, "&Prime;", ConstPublic.ascii_DblQuote, , , CompareMethod.Binary)
 
         ' Instr returns a position, and any nonzero value counts as True.
         If Instr(StringToStrip, "&#", CompareMethod.Text) Then
@@ -154,9 +155,10 @@ Public Class clsHTML
             StringToConvert = TrimHeadTagsF(StringToConvert)
             ' Breaks are turned into line breaks before tags are stripped, or they would be lost.
             StringToConvert = ConvertBRF(StringToConvert)
+            ' Tags go before entities are decoded, so an escaped angle bracket stays text.
+            StringToConvert = StripHTMLF(StringToConvert)
             StringToConvert = HTMLToCharF(StringToConvert)
             StringToConvert = cHTML.HTMLConstToCharF(StringToConvert)
-            StringToConvert = StripHTMLF(StringToConvert)
 
             'get rid of excessive carriage returns and line feeds
             StringToConvert = Replace(StringToConvert, CrLf.vbCr & CrLf.vbCr, CrLf.vbCrLf)

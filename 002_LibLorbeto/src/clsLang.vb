@@ -243,7 +243,8 @@ Public Class clsLang
                 ' Continue Do jumps to the EndOfStream test, so a file of only blanks and comments
                 ' leaves HasName False.
                 Do
-                    strThisline = tsTextFile.ReadLine
+                    ' An empty file gives Nothing, read as a blank line.
+                    strThisline = If(tsTextFile.ReadLine, "")
                     strThisline = strThisline.Trim
                     strThisline = CompatStd.Replace(strThisline, vbTab, "")
                     If strThisline = "" Then Continue Do
@@ -381,8 +382,9 @@ Public Class clsLang
         Dim IsUnicode As Boolean
         Try
             Dim strTemplatefilename As String = Path.Combine(LanguagesFolder, "Template.txt")
-            ' The template is always read as Unicode, whatever its encoding.
-            cFile.ReadUnicodeForced(strTemplatefilename, strFileContents)
+            ' The template is always read as Unicode, whatever its encoding. Without it every
+            ' language file would lose its translations, so nothing is conformed.
+            If Not cFile.ReadUnicodeForced(strTemplatefilename, strFileContents) Then Exit Sub
             Dim astrContent As String() = cText.TextStringToArray(strFileContents)
 
             lineno = 0
@@ -402,6 +404,7 @@ Public Class clsLang
             Next
         Catch ex As Exception
             cLog.AddAction(ex, MethodBase.GetCurrentMethod)
+            Exit Sub
         End Try
 
         Try
@@ -481,11 +484,12 @@ Public Class clsLang
                 colUsefulness.Add("# Unknown translation strings - - - - - - - - -", "", Nothing, Nothing)
                 colUsefulness.Add(vbCrLf, "", Nothing, Nothing)
                 'Now add any untranslateables to the bottom of the lang file. These should be added to the Template
-                For Each strValue In colSegregator.Values
+                For Each strKey In colSegregator.Keys
+                    strValue = colSegregator.Item(strKey)
                     If strValue = "" Then Continue For
                     If colUsefulness.Contains(strValue) Then Continue For
                     If strValue.StartsWith("#") Then Continue For
-                    colUsefulness.Add("# " & strValue, "", Nothing, Nothing)
+                    colUsefulness.Add("# " & strKey & "||" & strValue, "", Nothing, Nothing)
                 Next
                 colUsefulness.Add(vbCrLf, "", Nothing, Nothing)
                 colUsefulness.Add("# - - - - - - - - - - - - - - - - - - - - - -", "", Nothing, Nothing)

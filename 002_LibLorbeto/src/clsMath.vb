@@ -257,15 +257,15 @@ Public Class clsMath
     End Function
 
     ''' <summary>
-    ''' Decimals above 4 are capped at 4, and the pattern gets Decimals - 1 zeros after the point:
-    ''' Decimals = 3 gives "0.00".
+    ''' Decimals above 4 are capped at 4, and the pattern gets Decimals zeros after the point:
+    ''' Decimals = 3 gives "0.000", and 0 gives a whole number.
     ''' </summary>
     Public Function fFormat(ByVal Value As Double, ByVal Decimals As Integer) As String
         Dim FormatString$ = "0000000000"
         Try
             If Decimals > 4 Then Decimals = 4 'Max decimals
-            ' Decimals of 0 or less makes Substring throw, which sends control to the Catch below.
-            Dim Formatting As String = "0." & FormatString.Substring(0, Decimals - 1)
+            ' Decimals below 0 makes Substring throw, which sends control to the Catch below.
+            Dim Formatting As String = "0." & FormatString.Substring(0, Decimals)
             fFormat = Compat.CompatStd.Format(Value, Formatting)
             If CommaThousandSeparator() Then
                 fFormat = Compat.CompatStd.Replace(fFormat, ".", ",")

@@ -938,8 +938,8 @@ Public Class clsSettings
         Dim sSetting As String
         Dim i As Integer
 
-        ' store all the settings to the collection
-        For i = 1 To SetCount(SetName)
+        ' store all the settings to the collection, over the same slots DeleteASet removes
+        For i = 1 To SetCount(SetName) + 10
             sSetting = SetName & "_" & i
             ' if the file somehow had the setcount out then must not add what is not in the file
             If isSettingPresent(sSetting) Then
@@ -971,7 +971,8 @@ Public Class clsSettings
         Dim osetting As clsSetting
 
         Try
-            osetting = slSettings.Item(SettingTitle)
+            ' Commas are stripped as in AddSetting and isSettingPresent.
+            osetting = slSettings.Item(SettingTitle.Replace(",", ""))
             Return osetting
 
         Catch ex As Exception

@@ -10,11 +10,13 @@ Imports System.Text
 Public Class clsStream
     Dim ZipOpen As Boolean
     Dim strmZipInputStream As ZipInputStream
+    Dim strmZipFile As FileStream
     Public Function OpenZipForRead(ByVal Zipfile As String) As Boolean
         Try
             ' A failure here is not logged. ZipOpen stays False, so NextEntry returns Nothing and
             ' ReadNextEntryToString returns False.
-            strmZipInputStream = New ZipInputStream(File.OpenRead(Zipfile))
+            strmZipFile = File.OpenRead(Zipfile)
+            strmZipInputStream = New ZipInputStream(strmZipFile)
             ZipOpen = True
             Return True
         Catch ex As Exception
@@ -25,8 +27,10 @@ Public Class clsStream
 
     Public Function MoveToLocation(ByVal ZipLoc As Long) As Boolean
         Try
-            ' Any exception from Seek is reported as False.
-            strmZipInputStream.Seek(ZipLoc, IO.SeekOrigin.Begin)
+            ' The zip stream reads forwards only, so the file is moved to ZipLoc, the offset of an
+            ' entry, and read from there. Any exception from Seek is reported as False.
+            strmZipFile.Seek(ZipLoc, IO.SeekOrigin.Begin)
+            strmZipInputStream = New ZipInputStream(strmZipFile)
             Return True
         Catch ex As Exception
             Return False
@@ -54,11 +58,14 @@ Public Class clsStream
         ' Bounds 0 To 2048 make a 2049-byte buffer, and each Read fills up to that length.
         Dim bytBuffer(0 To 2048) As Byte
         Dim strBuilder As New StringBuilder
+        ' The decoder keeps a character split across two reads until its last byte arrives.
+        Dim Utf8Decoder As Decoder = New UTF8Encoding().GetDecoder
+        Dim Chars(0 To 2049) As Char
         Try
             intReadSize = strmZipInputStream.Read(bytBuffer, 0, bytBuffer.Length)
             Do While intReadSize > 0
                 If asUnicode Then
-                    strBuilder.Append(New UTF8Encoding().GetString(bytBuffer, 0, intReadSize))
+                    strBuilder.Append(Chars, 0, Utf8Decoder.GetChars(bytBuffer, 0, intReadSize, Chars, 0))
                 Else
                     ' ASCIIEncoding turns every byte above 127 into '?'.
                     strBuilder.Append(New ASCIIEncoding().GetString(bytBuffer, 0, intReadSize))

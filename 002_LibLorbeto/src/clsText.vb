@@ -41,7 +41,7 @@ Public Class clsText
       strWord = Regex.Escape(strWord)
       ' The trailing group lets an apostrophe and one letter or digit follow the word, so "dog"
       ' also matches "dog's". Len and strMatch then include that suffix.
-      col = New Regex("(?-i)(\b)" & strWord & "('?[A-Za-z0-9]?)(\b)", opts).Matches(strText)
+      col = New Regex("(\b)" & strWord & "('?[A-Za-z0-9]?)(\b)", opts).Matches(strText)
       For Each objMatch In col
         Dim objTM As New clsTextMatch
         objTM.Loc = objMatch.Index
@@ -314,7 +314,7 @@ Public Class clsText
     Dim li As Integer = Instr(BodyText, StringToFind, CompareMethod.Text)
     If li > 0 Then
       'get body - trim off subject line:
-      BodyText = BodyText.Substring(li + Len(StringToFind))
+      BodyText = BodyText.Substring(li - 1 + Len(StringToFind))
     End If
     StripToFirstMatch = BodyText
 
@@ -336,9 +336,9 @@ Public Class clsText
       If BodyText.EndsWith(StringToFind, Comp) Then
         Return ""
       Else
-        ' Searches backwards from the end with a binary comparison. For "a/b/c" and "/", li = 4
-        ' and Substring(4) gives "c".
-        Dim li As Integer = InstrRev(BodyText, StringToFind, -1, CompareMethod.Binary)
+        ' Searches backwards from the end, matching case only with MatchCase. For "a/b/c" and
+        ' "/", li = 4 and Substring(4) gives "c".
+        Dim li As Integer = InstrRev(BodyText, StringToFind, -1, If(MatchCase, CompareMethod.Binary, CompareMethod.Text))
         If li > 0 Then
           'get body - keep last string:
           BodyText = BodyText.Substring(li + StringToFind.Length - 1)
@@ -395,7 +395,8 @@ Public Class clsText
       Dim sb As StringBuilder = New StringBuilder()
       Dim sAnalyse As String = " A-Za-z0-9"
       If AlsoRetain.Length > 0 Then
-        sAnalyse = sAnalyse & Regex.Escape(AlsoRetain)
+        ' Escape leaves "-" and "]", which mean a range or the end inside a class.
+        sAnalyse = sAnalyse & Regex.Escape(AlsoRetain).Replace("-", "\-").Replace("]", "\]")
       End If
       Dim m As MatchCollection
       Dim mn As Match
@@ -829,6 +830,8 @@ Public Class clsText
         End If
         chPrev = ch
       Next
+      ' A separator at the end closes no further word.
+      If chPrev = " " And i > 0 Then i = i - 1
       ' Empty text gives 0, but any non-empty text counts as at least 1 word. For example, "one
       ' two  three" has 2 separator runs and gives 3.
       If i = 0 Then
@@ -995,8 +998,12 @@ Public Class clsText
 
       If arrMarkup.Length > 1 Then
         Dim strBlock As String
+        ' The text before the first OpenBlock is kept as it is.
+        Dim IsFirst As Boolean = True
         For Each strBlock In arrMarkup
-          If strBlock.Contains(CloseBlock) Then
+          If IsFirst Then
+            IsFirst = False
+          ElseIf strBlock.Contains(CloseBlock) Then
             Dim li As Integer
             Dim strBefore As String
             Dim strAfter As String
@@ -1009,6 +1016,9 @@ Public Class clsText
             strBefore = CompatStd.Replace(strBefore, Lookfor, ReplaceWith)
             'and add bits together to make whole again:
             strBlock = OpenBlock & strBefore & strAfter
+          Else
+            ' A block with no CloseBlock keeps its OpenBlock unchanged.
+            strBlock = OpenBlock & strBlock
           End If
           sbMarkup.Append(strBlock)
         Next
@@ -1078,10 +1088,10 @@ Public Class clsText
 		If strToFind.Length = 0 Or strToSearch.Length = 0 Then
 			Throw New Exception("Both strings must contain something")
 		End If
-		' The array is sized from the non-overlapping count plus one spare slot, and unused slots
-		' stay 0. For example, "abcab" with "ab" gives lenDiff 1, (5 - 1) / 2 + 1 = 3, and the
-		' result {1, 4, 0}.
-		Dim lenDiff As Integer = strToSearch.Replace(strToFind, "").Length
+		' The array is sized from the non-overlapping count in any case plus one spare slot, and
+		' unused slots stay 0. For example, "abcAb" with "ab" gives lenDiff 1, (5 - 1) / 2 + 1 = 3,
+		' and the result {1, 4, 0}.
+		Dim lenDiff As Integer = CompatStd.Replace(strToSearch, strToFind, "").Length
 		Dim arrCount As Integer = CInt((strToSearch.Length - lenDiff) / strToFind.Length) + 1
 		Dim arrResult = New Integer(arrCount - 1) {}
 		Dim li As Integer = Instr(strToSearch, strToFind, CompareMethod.Text)
@@ -1089,7 +1099,7 @@ Public Class clsText
 		Do While li > 0
 			arrResult(i) = li
 			i = i + 1
-			li = Instr(li + 1, strToSearch, strToFind, CompareMethod.Text)
+			li = Instr(li + strToFind.Length, strToSearch, strToFind, CompareMethod.Text)
 		Loop
 		Return arrResult
 	End Function

@@ -55,7 +55,7 @@ Public Class clsUndoOld
     End Function
 
     Public Function SnapAvailable() As Boolean
-        If iUndo >= 1 Then
+        If iUndo > 1 Then
             Return True
         Else
             Return False
@@ -102,7 +102,7 @@ Public Class clsUndoOld
         End If
     End Function
 
-    Public Function PopNextRedo() As Boolean
+    Public Function PopNextRedo() As String
         Try
             PopNextRedo = colUndo.Item(iUndo + 1)
             iUndo += 1

@@ -12,6 +12,10 @@ Public Module modMarkWords
       RTF = EnsureColourInRTF(cRTF, RTF, MarkWithColour)
 
       Dim colourIndex As Integer = GetColourIndex(cRTF, RTF, MarkWithColour)
+      ' The font and colour tables come before the text, so nothing up to the end of the colour
+      ' table is marked.
+      Dim TextStart As Integer = RTF.IndexOf("{\colortbl")
+      If TextStart >= 0 Then TextStart = RTF.IndexOf("}", TextStart)
 
       Dim strOpenTag As String = "\cfX "
       Dim strCloseTag As String = "\cf0 "
@@ -23,8 +27,9 @@ Public Module modMarkWords
         'Escape words so .NET doesn't treat them as a regular expressions
         Dim strWordEscaped As String = Regex.Escape(strWord)
         Dim strSustitute As String = strOpenTag & strWord & strCloseTag
-        'Always case sensitive - force the word to find itself while matching boundaries
-        Dim findRegex As New Regex("(?-i)(\b)(" & strWordEscaped & ")(\b)")
+        'Always case sensitive - force the word to find itself while matching boundaries, but never
+        'as a control word after a backslash
+        Dim findRegex As New Regex("(?-i)(?<!\\)(\b)(" & strWordEscaped & ")(\b)")
 
         'replace from bottom to top for offset
         Dim replacements As MatchCollection = findRegex.Matches(RTF)
@@ -34,7 +39,7 @@ Public Module modMarkWords
           Dim match As Match = replacements(i)
 
           'only replace exact matches
-          If match.Value = strWord Then
+          If match.Value = strWord And match.Index > TextStart Then
             RTF = findRegex.Replace(RTF, strSustitute, 1, match.Index)
           End If
         Next

@@ -17,7 +17,7 @@ Public Module modMarkupRoutines
   System.Drawing.Color.LightGreen, System.Drawing.Color.Turquoise, System.Drawing.Color.Pink,
   System.Drawing.Color.PaleGoldenrod, System.Drawing.Color.LightSalmon, System.Drawing.Color.LightSkyBlue}
 
-  Const MaxHighlightCount As Integer = 9
+  Const MaxHighlightCount As Integer = 7
   ''' <summary>
   ''' This is module-level, so all callers share it. MarkupHighlightToRTF resets it and counts the
   ''' tag numbers it converts.

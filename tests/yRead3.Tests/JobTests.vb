@@ -192,6 +192,8 @@ Public Class JobTests
                                        End Function)
         Assert.True(WaitFor(Function() WavFiles(Speech).Length = 2))
         OnUI(Sub() Pair.Dispose())
+        ' A dialog whose talker was never made stays open when a test button is clicked.
+        CallPrivate(OnUI(Function() New frmWordPair), "cmdTestOrig_Click", Nothing, EventArgs.Empty)
     End Sub
 
     <Fact>

@@ -60,6 +60,7 @@ Public Class LibraryTests
         Assert.DoesNotContain("<", Text)
         Assert.DoesNotContain("color", Text)
         Assert.Equal("", cHTML.HTMLToPlainTextF("   "))
+        Assert.Equal("1 < 2 and 3 > 2", cHTML.HTMLToPlainTextF("<p>1 &lt; 2 and 3 &gt; 2</p>"))
     End Sub
 
     <Fact>
@@ -67,6 +68,7 @@ Public Class LibraryTests
         Assert.Equal(3, cText.Wordcount("one two  three"))
         Assert.Equal(3, cText.Wordcount("well-known" & vbCrLf & "fact"))
         Assert.Equal(0, cText.Wordcount(""))
+        Assert.Equal(2, cText.Wordcount("one two" & vbLf))
         Assert.Equal("Text", cText.RemoveAllCRLFFromStartF(vbCrLf & vbLf & "Text"))
     End Sub
 

@@ -61,9 +61,12 @@ Public Class UpdaterTests
         cSettings.sSet("UpdateCheckV2Frequency", 3)
         Assert.False(Updater.DoCheckNow)
 
-        ' A check that finds a newer version counts as the last check.
+        ' A check counts as the last check, whether it finds a newer version or not.
         cSettings.sSet("UpdateCheckV2Frequency", 2)
         cSettings.sSet("UpdateSite", WebServer())
+        Assert.False(Updater.NewVersionAvailable(True, cWWW.GenVersionLink("yRead3", False), cWWW.GenDetailsLink("yRead3", False), "Upd.exe", Path.GetTempPath, "3.1.0.0", "yRead3"))
+        Assert.False(Updater.DoCheckNow)
+        cSettings.sSet("UpdateCheckV2Last", Date.Now.AddDays(-2))
         Assert.True(Updater.NewVersionAvailable(True, cWWW.GenVersionLink("yRead3", False), cWWW.GenDetailsLink("yRead3", False), "Upd.exe", Path.GetTempPath, "3.0.0.0", "yRead3"))
         Assert.False(Updater.DoCheckNow)
         cSettings.DeleteSettingByName("UpdateCheckV2Frequency")

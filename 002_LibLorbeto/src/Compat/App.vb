@@ -42,14 +42,14 @@ Namespace Compat
         End Function
 
         Function PathWithSlash() As String
-            Return IO.Path.Combine(Environment.CurrentDirectory, LibLorbeto.CyriRia.modFileSubs.SEPCHAR)
+            Return Globals.modGlobals.cFile.AddSlashIfMissing(Environment.CurrentDirectory)
         End Function
 
         Function Version() As String
             Version = ""
             Try
                 Dim Root As System.Diagnostics.FileVersionInfo = System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo
-                Version = Root.ProductMajorPart & "." & Root.ProductMinorPart & "." & Root.ProductPrivatePart & "." & Root.ProductBuildPart
+                Version = Root.ProductMajorPart & "." & Root.ProductMinorPart & "." & Root.ProductBuildPart & "." & Root.ProductPrivatePart
                 Root = Nothing
             Catch ex As Exception
                 Globals.modGlobals.cLog.AddAction(ex, System.Reflection.MethodInfo.GetCurrentMethod)

@@ -83,9 +83,9 @@ Public Module CompatStd
             compMeth = StringComparison.CurrentCulture
         End If
 
-        ' Simplest case is when data is just the separator
+        ' Simplest case is when the separator is not in the data
         Dim loc As Integer = strData.IndexOf(Sep, compMeth)
-        If loc = 0 Then
+        If loc < 0 Then
             Return New String() {strData}
         End If
 
@@ -159,8 +159,9 @@ Public Module CompatStd
             intseps = Nothing
             intSepsize = Sep.Length
             Do
-                ' Instr positions are 1-based, and the loop ends when Instr returns 0.
-                intseps = Instr(intseps + 1, strData, Sep, CompMeth)
+                ' Instr positions are 1-based, and the loop ends when Instr returns 0. The next search
+                ' starts after the whole separator, so adjacent separators never overlap.
+                intseps = Instr(intseps + If(intseps = 0, 1, intSepsize), strData, Sep, CompMeth)
                 If intseps > 0 Then
                     intpos.Add(intseps)
                 End If
@@ -517,7 +518,8 @@ Public Module CompatStd
 		Try
 			' LocaleID is used as a code page, and 0 selects the system default ANSI code page.
 			' Characters the code page cannot hold come back replaced. Any failure is logged and
-			' the input is returned unchanged.
+			' the input is returned unchanged. The case part of Conversion is applied first.
+			str = Microsoft.VisualBasic.Strings.StrConv(str, CType(Conversion And VbStrConv.ProperCase, Microsoft.VisualBasic.VbStrConv))
 			Dim convEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(LocaleID)
 			Dim uni As System.Text.Encoding = System.Text.Encoding.Unicode
 			' Convert the string into a byte array.

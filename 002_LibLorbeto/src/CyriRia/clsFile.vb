@@ -252,6 +252,8 @@ Public Class clsFile
 
             'copy them
             For Each FileName As String In AllFiles
+                ' Only files changed after AfterDate are copied.
+                If FileModifiedDate(IO.Path.Combine(SourceFolder, FileName)) <= AfterDate Then Continue For
                 ' PathOnly keeps the trailing separator: "D:\out\sub\a.txt" gives "D:\out\sub\".
                 ' File.Copy does not create folders, so this runs before each copy.
                 strRelative = PathOnly(IO.Path.Combine(DestFolder, FileName))

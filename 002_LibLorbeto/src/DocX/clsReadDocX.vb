@@ -246,6 +246,8 @@ Public Class clsReadDocX
     If CType(oElement, Break).Type IsNot Nothing AndAlso Not CType(oElement, Break).Type.Equals(BreakValues.Page) Then
      Continue For
     End If
+    ' A line break or page break ends the line.
+    sb.AppendLine("")
    End If
   Next
 

@@ -118,11 +118,12 @@ Public Class clsWriteDocX
                                             Call AlignLeft(DocP)
                                             DocR = NewRun(DocP, CurrentRPR)
                                         Case "[pb]"
-                                            ' The page break is appended as its own paragraph.
-                                            ' DocP is unchanged, so text after the tag still goes
-                                            ' into the paragraph created before the break until a
-                                            ' line break or paragraph tag.
+                                            ' The page break is appended as its own paragraph,
+                                            ' and text after the tag goes into a new paragraph
+                                            ' after the break.
                                             Call AddPageBreak(DocB)
+                                            DocP = NewParagraph(DocB, "scb")
+                                            DocR = NewRun(DocP, CurrentRPR)
                                         Case Else
                                             If Code.StartsWith("[h") Then
                                                 Call HighlightOn(DocR, Code)
@@ -158,7 +159,6 @@ Public Class clsWriteDocX
                     End Select
                 Loop Until I >= Markup.Length
                 If Buffer.Length > 0 Then
-                    DocR = NewRun(DocP, CurrentRPR)
                     Call AddText(DocR, Buffer.ToString)
                 End If
             End Using
@@ -276,7 +276,7 @@ Public Class clsWriteDocX
         End Select
 
         Hi.Val = C
-        R.AppendChild(Of RunProperties)(New Wordprocessing.RunProperties()).AppendChild(Of OpenXmlElement)(Hi.CloneNode(True))
+        R.RunProperties.AppendChild(Of OpenXmlElement)(Hi.CloneNode(True))
     End Sub
 
     Private Sub HighlightOff(ByVal R As Run)
@@ -297,7 +297,7 @@ Public Class clsWriteDocX
     End Sub
 
     Private Sub BoldOn(ByVal R As Run)
-        R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties()).Bold = _
+        R.RunProperties.Bold = _
           CType(B_On.CloneNode(True), Wordprocessing.Bold)
     End Sub
     ''' <summary>
@@ -314,41 +314,41 @@ Public Class clsWriteDocX
     Private U_Off As New Wordprocessing.Underline With {.Val = UnderlineValues.None}
 
     Private Sub BoldOff(ByVal R As Run)
-        Dim RP As Wordprocessing.RunProperties = R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties())
-        RP.AppendChild(Of OpenXmlElement)(B_Off.CloneNode(True))
+        Dim RP As Wordprocessing.RunProperties = R.RunProperties
+        RP.Bold = CType(B_Off.CloneNode(True), Wordprocessing.Bold)
     End Sub
 
     Private Sub UnderlineOn(ByVal R As Run)
-        R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties()).Underline = _
+        R.RunProperties.Underline = _
           CType(U_On.CloneNode(True), Wordprocessing.Underline)
     End Sub
 
     Private Sub UnderlineOff(ByVal R As Run)
         Dim RP As Wordprocessing.RunProperties
-        RP = R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties())
-        RP.AppendChild(Of OpenXmlElement)(U_Off.CloneNode(True))
+        RP = R.RunProperties
+        RP.Underline = CType(U_Off.CloneNode(True), Wordprocessing.Underline)
     End Sub
 
     Private Sub StrikeOn(ByVal R As Run)
-        R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties()).Strike = _
+        R.RunProperties.Strike = _
         CType(S_On.CloneNode(True), Wordprocessing.Strike)
     End Sub
 
     Private Sub StrikeOff(ByVal R As Run)
         Dim RP As Wordprocessing.RunProperties
-        RP = R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties())
-        RP.AppendChild(Of OpenXmlElement)(S_Off.CloneNode(True))
+        RP = R.RunProperties
+        RP.Strike = CType(S_Off.CloneNode(True), Wordprocessing.Strike)
     End Sub
 
     Private Sub ItalicsOn(ByVal R As Run)
-        R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties()).Italic = _
+        R.RunProperties.Italic = _
         CType(I_On.CloneNode(True), Wordprocessing.Italic)
     End Sub
 
     Private Sub ItalicsOff(ByVal R As Run)
         Dim RP As Wordprocessing.RunProperties
-        RP = R.AppendChild(Of Wordprocessing.RunProperties)(New RunProperties())
-        RP.AppendChild(Of OpenXmlElement)(I_Off.CloneNode(True))
+        RP = R.RunProperties
+        RP.Italic = CType(I_Off.CloneNode(True), Wordprocessing.Italic)
     End Sub
 
     Private Sub AddText(ByVal DocR As Run, ByVal strText As String)
@@ -383,17 +383,17 @@ Public Class clsWriteDocX
     End Sub
 
     Private Sub AlignCenter(ByVal P As Wordprocessing.Paragraph)
-        P.AppendChild(Of ParagraphProperties)(New ParagraphProperties()).Justification = _
+        P.ParagraphProperties.Justification = _
           New Justification() With {.Val = JustificationValues.Center}
     End Sub
 
     Private Sub AlignLeft(ByVal P As Wordprocessing.Paragraph)
-        P.AppendChild(Of ParagraphProperties)(New ParagraphProperties()).Justification = _
+        P.ParagraphProperties.Justification = _
           New Justification() With {.Val = JustificationValues.Left}
     End Sub
 
     Private Sub AlignRight(ByVal P As Wordprocessing.Paragraph)
-        P.AppendChild(Of ParagraphProperties)(New ParagraphProperties()).Justification = _
+        P.ParagraphProperties.Justification = _
           New Justification() With {.Val = JustificationValues.Right}
     End Sub
 
@@ -452,11 +452,11 @@ Public Class clsWriteDocX
 
     Private Function SecondaryCheck(ByVal strCode As String) As Boolean
         ' Style names may hold only ASCII letters and digits. The second pattern accepts "[h0]" to
-        ' "[h9]" and their closing forms.
-        Dim ReStyle As New System.Text.RegularExpressions.Regex("\[style=[a-zA-Z0-9]+\]")
+        ' "[h9]" and their closing forms. Both match the whole code only.
+        Dim ReStyle As New System.Text.RegularExpressions.Regex("^\[style=[a-zA-Z0-9]+\]$")
         Dim m As System.Text.RegularExpressions.Match = ReStyle.Match(strCode)
         If m.Success = True Then Return True
-        Dim Reh As New System.Text.RegularExpressions.Regex("\[/?h[0-9]\]")
+        Dim Reh As New System.Text.RegularExpressions.Regex("^\[/?h[0-9]\]$")
         m = Reh.Match(strCode)
         If m.Success = True Then Return True
         Return False

@@ -42,11 +42,11 @@ Public NotInheritable Class clsComparer(Of T)
         ' Get primitive values.
         Dim primx As IComparable = DirectCast(p.GetValue(x, Nothing), IComparable)
         Dim primy As IComparable = DirectCast(p.GetValue(y, Nothing), IComparable)
-        ' Compare values.
+        ' Compare values. Nothing sorts before any value.
         If mvarSortOrder = SortOrder.Ascending Then
-            Return primx.CompareTo(primy)
+            Return System.Collections.Comparer.Default.Compare(primx, primy)
         Else
-            Return primy.CompareTo(primx)
+            Return System.Collections.Comparer.Default.Compare(primy, primx)
         End If
     End Function
 

@@ -64,7 +64,7 @@ Public Class clsFind
 
     Private Function FindFirst() As Integer
         StartFrom = 0
-        Loc = 0
+        Loc = -1
         Len = 0
         Return DoFind() 'We are going forwards from the start
     End Function
@@ -94,18 +94,17 @@ Public Class clsFind
         Dim MatchRe As Match
 
         If CurrentFind.Direction = SearchDirection.Backwards Then
-            ' At Content.Length the position is kept so the first backwards search sees
-            ' everything. The -1 left by a miss is raised to 0.
-            If StartFrom > 0 And StartFrom <> Content.Length Then
-                StartFrom -= 1
-            ElseIf StartFrom < 0 Then
+            ' Right to left only finds matches that end at or before the position, so the previous
+            ' match start is kept and a match ending there is still found. The -1 left by a miss is
+            ' raised to 0.
+            If StartFrom < 0 Then
                 StartFrom = 0
             End If
         ElseIf CurrentFind.Direction = SearchDirection.Forwards Then
             ' Moves one past the previous match start so that match is not returned again, but
-            ' never past the last character.
+            ' never past the end. A search with no match yet starts where it is.
             If StartFrom >= 0 Then
-                If StartFrom < Content.Length - 1 Then StartFrom += 1
+                If Loc >= 0 And StartFrom < Content.Length Then StartFrom += 1
             ElseIf StartFrom < 0 Then
                 ' After a miss, forwards goes to the end of the text, so Find(True) is needed to
                 ' start over.

@@ -169,6 +169,7 @@ Namespace TaldeFen
                     End If
                 Next LC
                 strArray = Nothing
+                LoadAccounts = True
             Catch Ex As Exception
                 cLog.AddAction(Ex, System.Reflection.MethodBase.GetCurrentMethod)
             End Try

@@ -48,6 +48,14 @@ Namespace TaldeFen
 
             Catch Ex As Exception
                 Throw Ex
+            Finally
+                ' The attachments are disposed on their own, which closes their files on every
+                ' runtime, then the message.
+                If Message IsNot Nothing Then
+                    Message.Attachments.Dispose()
+                    Message.Dispose()
+                End If
+                If SMTP IsNot Nothing Then SMTP.Dispose()
             End Try
         End Function
 

@@ -56,6 +56,7 @@ Namespace TaldeFen
 			Password = ""
             AuthorisationRqd = False
             SSLRqd = False
+            StopAtLast = False
         End Sub
 
 

@@ -77,6 +77,7 @@ Namespace TaldeFen
                     End If
                 Next LC
                 aServers = Nothing
+                LoadServers = True
             Catch Ex As Exception
                 cLog.AddAction(Ex, System.Reflection.MethodBase.GetCurrentMethod)
             End Try

@@ -282,10 +282,10 @@ Public Class clsUpdater
                     mvarDownloadURL = strProgURL
                     RaiseEvent ShowOnLatest(Me.NewVersion.ToUpper)
 
-                    If bUpdateAvailable Then
+                    'Update web last check time (this was done in v2 only in CodeVB.frmMain.frmMain_Load but it only checked once per day and is now in class)
+                    modGlobals.cSettings.sSet("UpdateCheckV2Last", CompatStd.Now.Date)
 
-                        'Update web last check time (this was done in v2 only in CodeVB.frmMain.frmMain_Load but it only checked once per day and is now in class)
-                        modGlobals.cSettings.sSet("UpdateCheckV2Last", CompatStd.Now.Date)
+                    If bUpdateAvailable Then
 
                         RaiseEvent ShowOnStatus("Version " & Me.NewVersion.ToUpper & " Is available!", True)
                         modGlobals.cLog.AddAction("Version " & Me.NewVersion.ToUpper & " Is available!")

@@ -66,9 +66,9 @@ Public Module modStripRTF
                     Dim result() As String
                     If specialchar.Trim.Length > 0 Then
                         result = specialchar.Split(","c)
-                        If specialchar.Length = 4 Then
+                        If result.Length = 4 Then
                             colSpecialChar.Add(ChrW(CInt(result(1))) & ChrW(CInt(result(2))) & ChrW(CInt(result(3))), result(0), Nothing, Nothing)
-                        ElseIf specialchar.Length = 3 Then
+                        ElseIf result.Length = 3 Then
                             colSpecialChar.Add(ChrW(CInt(result(1))) & ChrW(CInt(result(2))), result(0), Nothing, Nothing)
                         Else
                             colSpecialChar.Add(ChrW(CInt(result(1))), result(0), Nothing, Nothing)
@@ -198,14 +198,16 @@ Public Module modStripRTF
 
 
                     ' Listed keywords start destinations whose text is dropped. For fldrslt, the
-                    ' text up to the next backslash is copied with "\fldrslt{" removed, e.g.
-                    ' "\fldrslt{Link\..." gives "Link".
+                    ' text after the keyword up to the next backslash or closing brace is copied
+                    ' without its opening brace, e.g. "\fldrslt{Link\..." and "\fldrslt Link}" give
+                    ' "Link".
                     If colKeywords.Contains(word) Then
                         If (word = "fldrslt") Then
                             'change the formatting so this appears
-
-                            OutText = inputRtf.Substring(m.Index, inputRtf.IndexOf("\", m.Index + 1) - m.Index)
-                            OutText = CompatStd.Replace(OutText, "\fldrslt{", "")
+                            Dim ResultEnd As Integer = inputRtf.IndexOfAny({"\"c, "}"c}, m.Index + m.Length)
+                            If ResultEnd < 0 Then ResultEnd = inputRtf.Length
+                            OutText = inputRtf.Substring(m.Index + m.Length, ResultEnd - m.Index - m.Length)
+                            OutText = CompatStd.Replace(OutText, "{", "")
                             result.Append(OutText)
                         End If
                         ignorable = True
@@ -334,11 +336,14 @@ Public Module modStripRTF
                                 If intVal < 0 Then
                                     intVal += 65536
                                 End If
-                                If Unicode Then
+                                ' Only a byte value can be part of a double-byte character; a larger
+                                ' value is the character itself.
+                                If Unicode And intVal < 256 Then
                                     ExtractUnicode(DoubleByteStack, CurrentCharset, intVal, result)
                                 Else
                                     Try
-                                        result.Append(Char.ConvertFromUtf32(intVal)) 'this function handles up to 2^21 which is all the unicodes
+                                        ' Each half of a surrogate pair comes as its own \u and is appended as it is.
+                                        result.Append(If(intVal >= &HD800 And intVal <= &HDFFF, CStr(ChrW(intVal)), Char.ConvertFromUtf32(intVal))) 'this function handles up to 2^21 which is all the unicodes
                                     Catch ex As Exception
                                         Throw
                                     End Try
@@ -410,7 +415,7 @@ Public Module modStripRTF
             OutText = result.ToString()
             ' Any open tags are closed at the end. The trailing line break is removed first so the
             ' closing tags sit on the last line of text, and one LF is added after them.
-            If cRTF.lBold Or cRTF.lItalic Or cRTF.lUnderline Or cRTF.lStrikeThru Or HighlightStack.Count > 0 Then
+            If cRTF.lBold Or cRTF.lItalic Or cRTF.lUnderline Or cRTF.lStrikeThru Or HighlightStack.Count > 0 Or cRTF.lAlignLeft Or cRTF.lAlignRight Or cRTF.lAlignCenter Then
                 OutText = cText.RemoveCRLFFromEndF(OutText)
                 If cRTF.lBold Then
                     OutText = OutText & "[/b]"

@@ -154,6 +154,7 @@ Public Class clsZip
         Dim Count As Integer
         Dim ZipEntryName As String
         Dim TotalFileCount As Integer = mvarEntries.Count
+        Dim AllAdded As Boolean = True
 
         ZipFiles = False
 
@@ -206,6 +207,8 @@ Public Class clsZip
                         s.Write(Buff, 0, Buff.Length)
                     Catch ex As Exception
                         cLog.AddAction("Zip error. File over 2gb in size?", System.Reflection.MethodInfo.GetCurrentMethod)
+                        ' The archive is still finished, but a lost entry is no success.
+                        AllAdded = False
                     End Try
 
                     ' Closed after the inner Catch, so a failed entry still releases the file
@@ -223,7 +226,7 @@ Public Class clsZip
             ' read.
             s.Finish()
             s.Close()
-            ZipFiles = True
+            ZipFiles = AllAdded
 
         Catch ex As Exception
 

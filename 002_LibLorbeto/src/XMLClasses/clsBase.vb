@@ -343,6 +343,7 @@ Public MustInherit Class clsBase
             mvarID = cXML.ExtractInt(XMLData, "ID")
             mvarUnused = cXML.ExtractBool(XMLData, "Unused")
             mvarInvisible = cXML.ExtractBool(XMLData, "Invisible")
+            mvarSortOrder = cXML.ExtractInt(XMLData, "SortOrder")
             mvarTITLE = cXML.ExtractCData(XMLData, "Title")
             mvarDesc = cXML.ExtractCData(XMLData, "Desc")
             mvarTags = cXML.ExtractCData(XMLData, "Tags")
@@ -484,7 +485,7 @@ Public Class clsFields
                 i = 1
                 strName = CollectionName & ColSuffix & i
                 Do While colFields.Contains(strName)
-                    With colFields(strName)
+                    With colFields.Item(strName)
                         ' Items are keyed by their stored field name.
                         cCol.Add(.Value, .Name)
                         i = i + 1
@@ -529,10 +530,9 @@ Public Class clsFields
     Public Sub AddToCollection(ByVal CollectionName As String, ByVal Value As String)
         Dim cCol As clsCollection(Of String)
 
-        cCol = Collection(CollectionName)
-
         Try
             RemoveFromCollection(CollectionName, Value)
+            cCol = Collection(CollectionName)
             cCol.Add(Value)
 
             ' Writing back through the setter erases and renumbers the whole collection from 1.
@@ -573,6 +573,8 @@ Public Class clsFields
                 If colFields.Contains(strName) Then
                     colFields.Remove(strName)
                     cCol.Remove(i)
+                    ' Written back so the numbering has no gap for the getter to stop at.
+                    Collection(CollectionName) = cCol
                 End If
             End If
         Catch ex As Exception
@@ -598,7 +600,7 @@ Public Class clsFields
         Get
             ' A missing name reads as an empty string instead of throwing.
             If colFields.Contains(Name) Then
-                Field = colFields(Name).Value
+                Field = colFields.Item(Name).Value
             Else
                 Field = ""
             End If
@@ -609,7 +611,7 @@ Public Class clsFields
             ' The first write creates the entry. Setting "" keeps the entry, but it is not written
             ' to XML.
             If colFields.Contains(Name) Then
-                objField = colFields(Name)
+                objField = colFields.Item(Name)
             Else
                 objField = New clsField()
                 objField.Name = Name

@@ -34,7 +34,7 @@ Public Class clsGenericBase(Of t As {New, clsBaseIface})
 
     Public ReadOnly Property ByIndex(Index As Integer) As t
         Get
-            If Index < 0 Or Index > Count() Then
+            If Index < 1 Or Index > Count() Then
                 Return cBlank
             End If
             Return colData.ByIndex(Index)
@@ -102,7 +102,7 @@ Public Class clsGenericBase(Of t As {New, clsBaseIface})
     End Sub
 
     Public Sub RemoveByIndex(Index As Integer)
-        If Index > 0 And Index < colData.Count() Then
+        If Index > 0 And Index <= colData.Count() Then
             colData.Remove(Index)
         End If
     End Sub
@@ -174,6 +174,9 @@ Public Class clsGenericBase(Of t As {New, clsBaseIface})
                 colData.Add(cObject, _key)
             ElseIf AfterIndex > 0 Then
                 colData.Add(cObject, _key, , AfterIndex)
+            Else
+                ' After position 0 is the start.
+                colData.Add(cObject, _key, 1)
             End If
             Return True
         Catch ex As Exception
@@ -281,7 +284,8 @@ Public Class clsGenericBase(Of t As {New, clsBaseIface})
         'It's quite possible that the sorted collection won't contain all the items in the original
         Dim colSorted As New clsCollection(Of t)
         For Each i As Integer In colIDs
-            colSorted.Add(ByID(i.ToString))
+            ' An ID that is not here gives no blank record.
+            If Contains(i) Then colSorted.Add(ByID(i.ToString))
         Next
         colData.Clear()
         For Each i As t In colSorted

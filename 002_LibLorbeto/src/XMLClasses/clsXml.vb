@@ -137,7 +137,7 @@ Public Class clsXml
     ''' <param name="StringtoStrip">The string to strip characters from</param>
     ''' <param name="Character">The character to Strip out of the string</param>
     ''' <remarks></remarks>
-    Public Sub RemoveChar(ByVal StringtoStrip As String, ByVal Character As String)
+    Public Sub RemoveChar(ByRef StringtoStrip As String, ByVal Character As String)
         If Character <> "" Then StringtoStrip = Replace(StringtoStrip, Character, "", 1, -1, CompareMethod.Text)
     End Sub
 #End Region
@@ -740,7 +740,7 @@ Public Class clsXml
                     End If
                 End If
                 loc += 1
-                lastTag = nextTag + SepLen
+                lastTag = nextTag + SepLen - 1
             Next
 
 
@@ -783,7 +783,7 @@ Public Class clsXml
             Content = Content.Replace(vbCr, "")
             Content = Content.Replace(vbLf, "")
             If Content.Contains("?") Then
-                Content = Content.Substring(0, (Content.IndexOf("?") - 1))
+                Content = Content.Substring(0, Content.IndexOf("?"))
             End If
             DecodedData = DecodeMime64ToArray(Content)
 
