@@ -56,6 +56,22 @@ Public Class TextRuleTests
     End Sub
 
     <Fact>
+    Public Sub DictionaryWordsAndLanguageFiles()
+        Dim Dictionary As New LibLorbeto.clsDict
+        Dictionary.LoadDict(TempFile("words.dic", "one" & vbCrLf))
+        Assert.True(Dictionary.AddNewWord("two", False))
+
+        Dim German As String = TempFile("Deutsch.txt", "Deutsch" & vbCrLf & "Hello||Hallo" & vbCrLf)
+        Dim Folder As String = IO.Path.GetDirectoryName(German)
+        Directory.CreateDirectory(IO.Path.Combine(Folder, "Languages"))
+        File.Move(German, IO.Path.Combine(Folder, "Languages", "Deutsch.txt"))
+        Dim Languages As New clsLang
+        Languages.Init(Folder)
+        Languages.ForceConformLanguageFiles()
+        Assert.Equal("Deutsch" & vbCrLf & "Hello||Hallo" & vbCrLf, File.ReadAllText(IO.Path.Combine(Folder, "Languages", "Deutsch.txt")))
+    End Sub
+
+    <Fact>
     Public Sub DocxKeepsFormattingBreaksAndTags()
         Dim Name As String = TempFile("out.docx", "")
         Assert.True(New DocX.clsWriteDocX().WriteMarkup("[c]Title[/c]" & vbLf & "a [ b [h1]lit[/h1] [b]bold[/b] plain[pb]Next [i]tail text", Name))
