@@ -1,8 +1,6 @@
 Imports System.Text.RegularExpressions
 
 Imports LibLorbeto.ConstPublic
-Imports LibLorbeto.LibLorbeto
-Imports LibLorbeto.TextConverter
 Imports RTB = LibLorbeto.RTB
 
 Imports LibLorbeto.VALRIRA

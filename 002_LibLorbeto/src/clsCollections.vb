@@ -1,4 +1,3 @@
-Imports LibLorbeto.Extensions
 Imports LibLorbeto.Globals
 
 Public Class clsCollections
