@@ -52,10 +52,6 @@ Class clsDict
 
     Public Sub AddWordPair(ByVal WordPair As clsWordPair)
         If Words Is Nothing Then Words = New Collection
-        With WordPair
-            .NewWord = .NewWord
-            .OriginalWord = .OriginalWord
-        End With
         Words.Add(WordPair)
     End Sub
 
@@ -84,7 +80,7 @@ Class clsDict
         Words = New Collection
 
         Dim DataFile As String
-        DataFile = IO.Path.Combine(DataPath, "yr3Dict.txt")
+        DataFile = IO.Path.Combine(DataPath, DictFile)
         If cFile.FileExists(DataFile) = False Then Exit Sub
 
         f = FreeFile()
@@ -99,7 +95,6 @@ Class clsDict
                 WordPair.OriginalWord = Left$(sLine, InStr(sLine, ",") - 1)
                 WordPair.NewWord = Mid$(sLine, InStr(sLine, ",") + 1)
                 Words.Add(WordPair)
-                WordPair = Nothing
             End If
         Loop
         FileClose(f)
@@ -117,7 +112,7 @@ ErrorHandler:
 
         F = FreeFile()
         Dim DataFile As String
-        DataFile = IO.Path.Combine(DataPath, "yr3Dict.txt")
+        DataFile = IO.Path.Combine(DataPath, DictFile)
         FileOpen(F, DataFile, OpenMode.Output)
 
         With Words

@@ -607,7 +607,7 @@ Friend Class frmMain
     Private Sub Talker_SpeakingWord(ByVal pos As Integer, ByVal Length As Integer, ByVal Word As String) Handles Talker.SpeakingWord
     End Sub
 
-    Private Sub Timer3_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TimerUpdate.Tick
+    Private Sub TimerUpdate_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TimerUpdate.Tick
         TimerUpdate.Enabled = False
         If Updater.NoAutoCheck = False Then
             If Updater.DoCheckNow Then
@@ -681,7 +681,7 @@ Friend Class frmMain
         End If
     End Sub
 
-    Private Sub mnuPron_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPron.Click
+    Private Sub mnuPron_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPron.Click
         Dim F As New frmLex
         F.ShowDialog()
     End Sub
@@ -804,7 +804,7 @@ Friend Class frmMain
         cFile.MoveIfMissingAndDelete(My.Application.Info.DirectoryPath, "Catalogue.txt", DataPath)
         cFile.MoveIfMissingAndDelete(My.Application.Info.DirectoryPath, "ls-R", DataPath)
         cFile.MoveIfMissingAndDelete(My.Application.Info.DirectoryPath, "log.txt", DataPath)
-        cFile.MoveIfMissingAndDelete(My.Application.Info.DirectoryPath, "yr3Dict.txt", DataPath)
+        cFile.MoveIfMissingAndDelete(My.Application.Info.DirectoryPath, DictFile, DataPath)
     End Sub
 
     Private Sub CheckForBetaVersionToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckForBetaVersionToolStripMenuItem.Click
