@@ -92,27 +92,27 @@ Public Module modRTFSubs
     ''' </summary>
     Public Function ReformatRTFParaF(ByVal cRTF As LibLorbeto.clsRTF, ByVal RTFText As String) As String
         If RTFText.Contains("\fi") Then
-            Dim fostertext As New System.Text.RegularExpressions.Regex("\\fi[0-9]+\\")
-            RTFText = fostertext.Replace(RTFText, "\fi80\")
+            Dim re As New System.Text.RegularExpressions.Regex("\\fi[0-9]+\\")
+            RTFText = re.Replace(RTFText, "\fi80\")
         End If
         If RTFText.Contains("\pard\") Then
-            Dim fostertext As New System.Text.RegularExpressions.Regex("\\pard\\")
-            RTFText = fostertext.Replace(RTFText, "\pard\qj\")
+            Dim re As New System.Text.RegularExpressions.Regex("\\pard\\")
+            RTFText = re.Replace(RTFText, "\pard\qj\")
         End If
 
         If RTFText.Contains("\li") Then
-            Dim fostertext As New System.Text.RegularExpressions.Regex("\\li[0-9]+\\")
-            RTFText = fostertext.Replace(RTFText, "\li0\")
+            Dim re As New System.Text.RegularExpressions.Regex("\\li[0-9]+\\")
+            RTFText = re.Replace(RTFText, "\li0\")
         End If
 
         If RTFText.Contains("\li") Then
-            Dim fostertext As New System.Text.RegularExpressions.Regex("\\li[0-9]+[ ]")
-            RTFText = fostertext.Replace(RTFText, "\li0 ")
+            Dim re As New System.Text.RegularExpressions.Regex("\\li[0-9]+[ ]")
+            RTFText = re.Replace(RTFText, "\li0 ")
         End If
 
         If RTFText.Contains("\sa") Then
-            Dim fostertext As New System.Text.RegularExpressions.Regex("\\sa[0-9]+\\")
-            RTFText = fostertext.Replace(RTFText, "\sa20\")
+            Dim re As New System.Text.RegularExpressions.Regex("\\sa[0-9]+\\")
+            RTFText = re.Replace(RTFText, "\sa20\")
         End If
 
         Return RTFText

@@ -1,5 +1,4 @@
 Namespace Compat
-    'AppG
     Public Module App
         ''' <summary>
         ''' Returns whatever IsXPorGreater reports; any exception gives False.
@@ -48,9 +47,8 @@ Namespace Compat
         Function Version() As String
             Version = ""
             Try
-                Dim Root As System.Diagnostics.FileVersionInfo = System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo
-                Version = Root.ProductMajorPart & "." & Root.ProductMinorPart & "." & Root.ProductBuildPart & "." & Root.ProductPrivatePart
-                Root = Nothing
+                Dim VersionInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo
+                Version = VersionInfo.ProductMajorPart & "." & VersionInfo.ProductMinorPart & "." & VersionInfo.ProductBuildPart & "." & VersionInfo.ProductPrivatePart
             Catch ex As Exception
                 Globals.modGlobals.cLog.AddAction(ex, System.Reflection.MethodInfo.GetCurrentMethod)
             End Try

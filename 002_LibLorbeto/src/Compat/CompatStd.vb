@@ -151,12 +151,12 @@ Public Module CompatStd
             Dim myval As String
             Dim i As Integer  '=> # of sub strings in returnArray
             Dim intpos As New Collection(Of Integer)
-            Dim helpint As Integer
+            Dim PieceStart As Integer
             Dim intSepsize As Integer
             Dim returnArray() As String
 
             ' Find all separators
-            intseps = Nothing
+            intseps = 0
             intSepsize = Sep.Length
             Do
                 ' Instr positions are 1-based, and the loop ends when Instr returns 0. The next search
@@ -175,23 +175,23 @@ Public Module CompatStd
             End If
             Lim = i
             ReDim returnArray(Lim - 1)
-            helpint = 0
+            PieceStart = 0
             c = 0
-            Dim xx As Integer
+            Dim PieceLength As Integer
             For Each intseps In intpos
                 ' find next substring
-                xx = intseps - (helpint + 1)
+                PieceLength = intseps - (PieceStart + 1)
                 returnArray(c) = ""
                 If c < Lim - 1 Then
-                    myval = strData.Substring(helpint, xx)
+                    myval = strData.Substring(PieceStart, PieceLength)
                     If myval Is Nothing Then
                         returnArray(c) = ""
                     Else
                         returnArray(c) = myval
                     End If
                 Else
-                    If helpint < strData.Length And helpint > 0 Then
-                        myval = strData.Substring(helpint)
+                    If PieceStart < strData.Length And PieceStart > 0 Then
+                        myval = strData.Substring(PieceStart)
                         If myval Is Nothing Then
                             returnArray(c) = ""
                         Else
@@ -201,7 +201,7 @@ Public Module CompatStd
                 End If
                 c = c + 1
                 ' new starting position is last on + separator len
-                helpint = intseps + intSepsize - 1
+                PieceStart = intseps + intSepsize - 1
             Next
 
             Return returnArray

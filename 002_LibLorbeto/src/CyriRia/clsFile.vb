@@ -174,22 +174,22 @@ Public Class clsFile
     ''' copy failed.
     ''' </summary>
     Public Function CopyFileIfNewer(ByVal Sourcefilename As String, ByVal DestFilename As String) As Boolean
-        Dim Cop As Boolean = False
+        Dim DoCopy As Boolean = False
         Dim ReturnBool As Boolean = False
         Try
             If FileExists(DestFilename) Then
                 If FirstFileNewer(Sourcefilename, DestFilename) Then
-                    Cop = True
+                    DoCopy = True
                 End If
             Else
-                Cop = True
+                DoCopy = True
             End If
         Catch ex As Exception
             ' A failed date check leans toward copying rather than skipping.
-            Cop = True
+            DoCopy = True
             cLog.AddAction(ex, System.Reflection.MethodInfo.GetCurrentMethod())
         End Try
-        If Cop Then
+        If DoCopy Then
             Try
                 ReturnBool = CopyFile(Sourcefilename, DestFilename)
             Catch ex As Exception

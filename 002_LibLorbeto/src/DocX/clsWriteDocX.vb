@@ -456,8 +456,8 @@ Public Class clsWriteDocX
         Dim ReStyle As New System.Text.RegularExpressions.Regex("^\[style=[a-zA-Z0-9]+\]$")
         Dim m As System.Text.RegularExpressions.Match = ReStyle.Match(strCode)
         If m.Success = True Then Return True
-        Dim Reh As New System.Text.RegularExpressions.Regex("^\[/?h[0-9]\]$")
-        m = Reh.Match(strCode)
+        Dim ReHighlight As New System.Text.RegularExpressions.Regex("^\[/?h[0-9]\]$")
+        m = ReHighlight.Match(strCode)
         If m.Success = True Then Return True
         Return False
     End Function

@@ -139,7 +139,7 @@ Namespace TaldeFen
             Dim strContent As String = ""
             Dim strArray(1) As String
             Dim LC As Integer
-            Dim org As clsAccount
+            Dim lAccount As clsAccount
 
             LoadAccounts = False
             cPOP3Servers.LoadServers()
@@ -156,19 +156,18 @@ Namespace TaldeFen
                     ' Text comparison, so the tag matches in any letter case; chunks without an
                     ' opening tag are skipped.
                     If CompatStd.Instr(1, strArray(LC), "<Account>", CompatStd.CompareMethod.Text) > 0 Then
-                        org = New clsAccount
-                        org.CreateFromXML(strArray(LC))
+                        lAccount = New clsAccount
+                        lAccount.CreateFromXML(strArray(LC))
                         ' AddReplace keys by ID, so a duplicate ID in the file replaces the
                         ' earlier entry, and an ID of zero or less gets a new one. A failure stops
                         ' loading and keeps the accounts read so far.
-                        If Not AddReplace(org) Then
+                        If Not AddReplace(lAccount) Then
                             LoadAccounts = False
-                            cLog.AddAction("Unable to add Account " & org.Title & " to project.")
+                            cLog.AddAction("Unable to add Account " & lAccount.Title & " to project.")
                             Exit Function
                         End If
                     End If
                 Next LC
-                strArray = Nothing
                 LoadAccounts = True
             Catch Ex As Exception
                 cLog.AddAction(Ex, System.Reflection.MethodBase.GetCurrentMethod)

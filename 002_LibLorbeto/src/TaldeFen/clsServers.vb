@@ -76,7 +76,6 @@ Namespace TaldeFen
                         End If
                     End If
                 Next LC
-                aServers = Nothing
                 LoadServers = True
             Catch Ex As Exception
                 cLog.AddAction(Ex, System.Reflection.MethodBase.GetCurrentMethod)

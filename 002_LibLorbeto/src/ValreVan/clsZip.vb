@@ -64,17 +64,17 @@ Public Class clsZip
     ''' </summary>
     Sub AddEntries(ByVal SourceFolder As String, ByVal ValidExtensions As String, ByVal RootFolder As String, ByVal Recursed As Boolean)
 
-        Dim Conc As New clsCollection(Of String)
+        Dim FoundFiles As New clsCollection(Of String)
         If Recursed = True Then
-            cFile.FillFilesRecursed(SourceFolder, ValidExtensions, Conc)
+            cFile.FillFilesRecursed(SourceFolder, ValidExtensions, FoundFiles)
         Else
-            cFile.FillFiles(SourceFolder, ValidExtensions, Conc)
+            cFile.FillFiles(SourceFolder, ValidExtensions, FoundFiles)
         End If
 
         Dim FileIt As String
         Dim Entry As clsEntry
 
-        For Each FileIt In Conc
+        For Each FileIt In FoundFiles
 
             Entry = New clsEntry
             With Entry
