@@ -38,7 +38,7 @@ Namespace SJSpeech
 
         Public Sub SetToPitch(ByVal Pitch As Short)
             Setting = True
-            trkPitch.Value = Math.Max(trkPitch.Minimum, Math.Min(trkPitch.Maximum, CInt(Pitch)))
+            trkPitch.Value = Math.Max(trkPitch.Minimum, Math.Min(trkPitch.Maximum, Pitch))
             Setting = False
         End Sub
 

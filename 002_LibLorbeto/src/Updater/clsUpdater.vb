@@ -95,7 +95,7 @@ Public Class clsUpdater
                 NewMinorRevision = CInt(CompatStd.Val(strData(3)))
 
                 If strData.Length > 4 Then
-                    RevLetter = (strData(4))
+                    RevLetter = strData(4)
                 End If
             End If
 
@@ -220,7 +220,7 @@ Public Class clsUpdater
         Dim AppMajorRevision As Integer
         Dim AppMinor As Integer
         Dim AppMinorRevision As Integer
-        Dim strTmp As String
+        Dim AppLetter As String
         Dim myData As String
         Dim strProgURL As String
         Dim WebMajor As Integer
@@ -237,8 +237,8 @@ Public Class clsUpdater
             modGlobals.cLog.AddAction("Download path would be " & SaveToFolder)
 
             ' Extract the version
-            strTmp = ""
-            ExtractVersionFromAppVer(CurrentVersion, AppMajor, AppMajorRevision, AppMinor, AppMinorRevision, strTmp)
+            AppLetter = ""
+            ExtractVersionFromAppVer(CurrentVersion, AppMajor, AppMajorRevision, AppMinor, AppMinorRevision, AppLetter)
 
             If Not SuppressForm Then
                 RaiseEvent BringFormToFront()
@@ -277,7 +277,7 @@ Public Class clsUpdater
                     If WebMajor >= AppMajor And WebMajorRevision > AppMajorRevision Then bUpdateAvailable = True
                     If WebMajor >= AppMajor And WebMajorRevision >= AppMajorRevision And WebMinor > AppMinor Then bUpdateAvailable = True
                     If WebMajor >= AppMajor And WebMajorRevision >= AppMajorRevision And WebMinor >= AppMinor And WebMinorRevision > AppMinorRevision Then bUpdateAvailable = True
-                    If WebMajor >= AppMajor And WebMajorRevision >= AppMajorRevision And WebMinor >= AppMinor And WebMinorRevision >= AppMinorRevision And WebLetter > strTmp Then bUpdateAvailable = True
+                    If WebMajor >= AppMajor And WebMajorRevision >= AppMajorRevision And WebMinor >= AppMinor And WebMinorRevision >= AppMinorRevision And WebLetter > AppLetter Then bUpdateAvailable = True
 
                     mvarDownloadURL = strProgURL
                     RaiseEvent ShowOnLatest(Me.NewVersion.ToUpper)
@@ -323,7 +323,6 @@ Public Class clsUpdater
                 NewMinorRevision = 0
                 RevLetter = ""
                 ProgURL = ""
-                ExtractVersionFromWebFile = False
                 Exit Function
             End If
 
