@@ -211,13 +211,11 @@ Public Class clsHTML
     End Function
 
     Public Function ConvertHTMLToChar(ByVal StringToStrip As String) As String
-        Dim sTemp As String = System.Web.HttpUtility.HtmlDecode(StringToStrip)
-        Return sTemp
+        Return System.Web.HttpUtility.HtmlDecode(StringToStrip)
     End Function
 
     Public Function ConvertCharToHTML(ByVal StringToStrip As String) As String
-        Dim sTemp As String = System.Web.HttpUtility.HtmlEncode(StringToStrip)
-        Return sTemp
+        Return System.Web.HttpUtility.HtmlEncode(StringToStrip)
     End Function
 
     Public Function TrimHeadTagsF(ByVal LoadedString As String) As String

@@ -297,8 +297,7 @@ Public Class clsLog
     ''' </summary>
     Public ReadOnly Property GetLatest() As String
         Get
-            Dim RetVal As String = mvarLatestError
-            Return RetVal
+            Return mvarLatestError
         End Get
     End Property
 

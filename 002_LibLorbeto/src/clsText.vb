@@ -91,30 +91,25 @@ Public Class clsText
   End Function
 
   Public Function ToUpper(strSrc As String) As String
-    Dim strTrg As String = strSrc.ToUpper()
-    Return strTrg
+    Return strSrc.ToUpper()
   End Function
 
   Public Function ToLower(strSrc As String) As String
-    Dim strTrg As String = strSrc.ToLower()
-    Return strTrg
+    Return strSrc.ToLower()
   End Function
 
   Public Function AddDoubleQuotes(BareString As String) As String
-    Dim strRes As String = Me.DblQuote & BareString & Me.DblQuote
-    Return strRes
+    Return Me.DblQuote & BareString & Me.DblQuote
   End Function
   Public Function AddQuotes(BareString As String) As String
-    Dim strRes As String = Me.DblQuote & BareString & Me.DblQuote
-    Return strRes
+    Return Me.DblQuote & BareString & Me.DblQuote
   End Function
   ''' <summary>
   ''' Removes every straight double quote anywhere in the string. StripDblQuotes removes only one at
   ''' each end.
   ''' </summary>
   Public Function RemoveQuotes(StringWithQuotes As String) As String
-    Dim strRes As String = CompatStd.Replace(StringWithQuotes, Me.DblQuote, "")
-    Return strRes
+    Return CompatStd.Replace(StringWithQuotes, Me.DblQuote, "")
   End Function
   Public Function AddSingleQuotes(BareString As String) As String
     Return "'" & BareString & "'"
@@ -372,7 +367,7 @@ Public Class clsText
 
       If TextString.Length = 1 Then Return TextString.ToUpper
 
-      TextString = CChar(TextString.Substring(0, 1).ToUpper()) & TextString.Substring(1)
+      TextString = TextString.Substring(0, 1).ToUpper() & TextString.Substring(1)
       Return TextString
 
     Catch  ex As Exception
@@ -661,8 +656,7 @@ Public Class clsText
     End Function
 
 	Public Function RemovePunctuationFOLD(StringToClean As String) As String
-		Dim strResult = Me.RemoveAllPunctuationOLD(StringToClean)
-		Return strResult
+		Return Me.RemoveAllPunctuationOLD(StringToClean)
 	End Function
 
 	Public Function RemoveAllPunctuationOLD(StringToClean As String) As String
@@ -731,8 +725,7 @@ Public Class clsText
   End Function
 
 	Public Function CleanCRLFF(StringToClean As String) As String
-		Dim strResult = Me.CRLFToSpaces(StringToClean)
-		Return strResult
+		Return Me.CRLFToSpaces(StringToClean)
 	End Function
 
 	''' <summary>

@@ -1266,8 +1266,7 @@ LocalExit:
         If intPos = 0 Then
             Return StringToCheck
         End If
-        Dim strTemp As String = Left(StringToCheck, intPos - 1)
-        Return strTemp
+        Return Left(StringToCheck, intPos - 1)
 
     End Function
 

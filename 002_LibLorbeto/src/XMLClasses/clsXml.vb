@@ -14,8 +14,7 @@ Public Class clsXml
         Get
             ' Chr(34) and Convert.ToChar(34) are both the double quote, giving <?xml version="1.0"
             ' encoding="utf-8"?>.
-            Dim XMLHeader As String = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Convert.ToChar(34) & "utf-8" & Convert.ToChar(34) & "?>"
-            Return XMLHeader
+            Return "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Convert.ToChar(34) & "utf-8" & Convert.ToChar(34) & "?>"
         End Get
     End Property
     Public ReadOnly Property XMLHeaderV6 As String
@@ -34,8 +33,7 @@ Public Class clsXml
             ' encoding on differently configured machines. The text must be written in that same
             ' encoding for the declaration to match.
             Dim strCode As String = System.Text.Encoding.Default.BodyName
-            Dim strHeader As String = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & strCode & Chr(34) & "?>"
-            Return strHeader
+            Return "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & strCode & Chr(34) & "?>"
         End Get
     End Property
 #End Region

@@ -39,8 +39,7 @@ Namespace ZalveRix
 
 		Public ReadOnly Property DictionaryFolder As String
 			Get
-				Dim sRet = Me.DictPath
-				Return sRet
+				Return Me.DictPath
 			End Get
 		End Property
 
