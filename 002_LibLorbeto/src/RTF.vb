@@ -587,8 +587,8 @@ Public Class clsRTF
     ''' </summary>
     Private Sub Initialise()
         If MarkupKeywordsInitialised = False Then
-            Dim Mks() As String = Split(My.Resources.MarkupKeywords, vbCrLf, False)
-            For Each Keyword As String In Mks
+            Dim Keywords() As String = Split(My.Resources.MarkupKeywords, vbCrLf, False)
+            For Each Keyword As String In Keywords
                 If Keyword.Length > 0 Then
                     colMarkupKeywords.Add(Keyword, Keyword, Nothing, Nothing)
                 End If

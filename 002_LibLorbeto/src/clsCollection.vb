@@ -68,12 +68,12 @@ Public Class clsCollection(Of T)
                     Return True
                 Else
                     'Item required if we get here
-                    Dim oBFIt As T = CType(Before, T)
+                    Dim Anchor As T = CType(Before, T)
                     Dim iFoundPos As Boolean
                     For i = 0 To cCol.Count - 1
                         ' Only the first equal item is the anchor. An item that is Nothing in
                         ' the collection throws here, which makes Add return False.
-                        If cCol(i).Item.Equals(oBFIt) Then
+                        If cCol(i).Item.Equals(Anchor) Then
                             cCol.Insert(i, cNewItem)
                             iFoundPos = True
                             Exit For
@@ -95,10 +95,10 @@ Public Class clsCollection(Of T)
                     Return True
                 Else
                     'Item required if we get here
-                    Dim oBFIt As T = CType(After, T)
+                    Dim Anchor As T = CType(After, T)
                     Dim iFoundPos As Boolean
                     For i = 0 To cCol.Count - 1
-                        If cCol(i).Item.Equals(oBFIt) Then
+                        If cCol(i).Item.Equals(Anchor) Then
                             cCol.Insert(i + 1, cNewItem)
                             iFoundPos = True
                             Exit For

@@ -163,7 +163,7 @@ Public Class clsText
   End Function
 
   Public Function TrimCommasAndSpaces(TextString As String) As String
-		TrimCommasAndSpaces = TextString.Trim(CChar(" "), CChar(","))
+		TrimCommasAndSpaces = TextString.Trim(" "c, ","c)
 	End Function
 
 	Public Function TrimChars(TextString As String, Chars As String) As String
@@ -220,7 +220,7 @@ Public Class clsText
 			' The extra array slot stays Chr(0), so trailing NULs are also eaten.
 			Dim chArr = New [Char](Chars.Length) {}
 			For i = 0 To Chars.Length - 1
-				chArr(i) = CChar(Chars.Substring(i, 1))
+				chArr(i) = Chars(i)
 			Next
 			EatFromEnd = Content.TrimEnd(chArr)
 		Else
@@ -801,8 +801,8 @@ Public Class clsText
       Dim chDash As Char = "-"
       ' Chr(150) and Chr(151) are treated as word separators, like CR, LF and hyphen. This means
       ' "well-known" counts as two words.
-      Dim chAgh1 As Char = Chr(150)
-      Dim chAgh2 As Char = Chr(151)
+      Dim chNDash As Char = Chr(150)
+      Dim chMDash As Char = Chr(151)
 
       Dim charray As Char() = StringToCheck.ToCharArray
 
@@ -813,7 +813,7 @@ Public Class clsText
           If chPrev <> " " Then
             i = i + 1
           End If
-        ElseIf ch = vbCr Or ch = vbLf Or ch = chDash Or ch = chAgh1 Or ch = chAgh2 Then
+        ElseIf ch = vbCr Or ch = vbLf Or ch = chDash Or ch = chNDash Or ch = chMDash Then
           ' The separator is rewritten as a space so that a run of mixed separators, such as CR LF
           ' or " - ", counts only once.
           ch = " "

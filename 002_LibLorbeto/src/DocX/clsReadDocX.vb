@@ -139,18 +139,18 @@ Public Class clsReadDocX
     Not TypeOf dbChild Is FontSize Then
 
       If TypeOf dbChild Is Italic Then
-       Dim itl As Italic = (CType(dbChild, Italic))
+       Dim itl As Italic = CType(dbChild, Italic)
 
        ' An element with no Val attribute means the property is on. Explicit values are checked
        ' after the loop.
        If itl.Val Is Nothing Then bIsItalic = True
 
       ElseIf TypeOf dbChild Is Bold Then
-       Dim bld As Bold = (CType(dbChild, Bold))
+       Dim bld As Bold = CType(dbChild, Bold)
 
        If bld.Val Is Nothing Then bIsBold = True
       ElseIf TypeOf dbChild Is Strike Then
-       Dim sk As Strike = (CType(dbChild, Strike))
+       Dim sk As Strike = CType(dbChild, Strike)
 
        If sk.Val Is Nothing Then bIsStrikethrough = True
       End If
