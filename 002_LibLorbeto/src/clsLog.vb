@@ -81,12 +81,11 @@ Public Class clsLog
     End Sub
 
     ''' <summary>
-    ''' Every logging method ends here. mvarLatestError is updated for every line, not only for
-    ''' errors.
+    ''' Every logging method ends here, and each line becomes mvarLatestLine.
     ''' </summary>
     Public Sub Add(ByVal LogText As String)
         LogText = AddTimeStamp(LogText)
-        mvarLatestError = LogText
+        mvarLatestLine = LogText
         colLog.Add(LogText)
         Console.WriteLine(LogText)
     End Sub
@@ -290,14 +289,14 @@ Public Class clsLog
         End Try
     End Sub
 
-    Private mvarLatestError As String
+    Private mvarLatestLine As String
 
     ''' <summary>
     ''' The last line added of any kind, timestamp included. It is Nothing until the first Add.
     ''' </summary>
     Public ReadOnly Property GetLatest() As String
         Get
-            Return mvarLatestError
+            Return mvarLatestLine
         End Get
     End Property
 
