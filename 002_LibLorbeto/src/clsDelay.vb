@@ -1,6 +1,6 @@
 Public Class clsDelay
     Event DoEventNow()
-    Private f As Single
+    Private NextEventAt As Single
 
     ''' <summary>
     ''' Waits in 100 ms slices and raises DoEventNow after each one so a handler can keep the UI
@@ -40,9 +40,9 @@ Public Class clsDelay
     Public Sub RegularDoEvents()
         Dim i As Double = Date.Now.TimeOfDay.TotalMilliseconds
         ' A time of day before the last event means the clock passed midnight.
-        If i > f Or i + 300 < f Then
+        If i > NextEventAt Or i + 300 < NextEventAt Then
             RaiseEvent DoEventNow()
-            f = i + 300
+            NextEventAt = i + 300
         End If
     End Sub
 

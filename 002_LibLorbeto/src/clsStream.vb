@@ -39,8 +39,7 @@ Public Class clsStream
 
 
     Public Function NextEntry() As ZipEntry
-        ' Comparing a Boolean with 0 is the same as testing for False.
-        If ZipOpen = 0 Then
+        If Not ZipOpen Then
             Return Nothing
         Else
             ' Returns Nothing once no entries remain.
@@ -49,9 +48,9 @@ Public Class clsStream
     End Function
 
     Public Function ReadNextEntryToString(ByRef strData As String, ByVal asUnicode As Boolean) As Boolean
-        ReadNextEntryToString = 0
+        ReadNextEntryToString = False
         strData = ""
-        If ZipOpen = 0 Then
+        If Not ZipOpen Then
             Return False
         End If
         Dim intReadSize As Integer = 2048
